@@ -18,6 +18,11 @@ Friend Class clsDiagCells
     End Get
   End Property
   
+  ' Appends an item; enumeration returns items in this order.
+  Public Sub Add(ByVal item As clsDiagCell)
+    mCol.Add(item)
+  End Sub
+  
   ' Load the collection initializing the
   ' enclosed variables.
   Private Sub Class_Initialize_Renamed()

@@ -879,7 +879,7 @@ SetCharacterError:
 
     End Function
 
-    Public Function CallFinalizeMethod() As Object
+    Public Function CallFinalizeMethod() As Object Implements _IControlType.CallFinalizeMethod
         Me.Finalize()
         GC.SuppressFinalize(Me)
     End Function

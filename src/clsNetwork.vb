@@ -374,7 +374,7 @@ PROC_ERR:
                         System.Threading.Thread.Sleep(iMsgTimeOut * 1000)
                     End If
 
-                    newmsg1.Data = objPanel.OutputData
+                    newmsg1.Data = CopyArray(objPanel.OutputData)
                     ReDim newbytedata(UBound(newmsg1.Data))
                     newbytedata = newmsg1.Data
 
@@ -464,7 +464,7 @@ PROC_ERR:
                 gPIF.GetParam(55, 0, 5, iMsgTimeOut)
                 System.Threading.Thread.Sleep(iMsgTimeOut * 1000)
 
-                newmsg1.Data = objPanel.OutputData
+                newmsg1.Data = CopyArray(objPanel.OutputData)
                 ReDim newbytedata(UBound(newmsg1.Data))
                 newbytedata = newmsg1.Data
 
@@ -837,7 +837,7 @@ PROC_ERR:
 			If m_sName = "" Then _IControlType_Name = GetMultiString(1356) Else _IControlType_Name = m_sName
 		End Get
 		Set(ByVal Value As String)
-			Name = m_sName
+			m_sName = Value
 		End Set
 	End Property
 	
@@ -1242,9 +1242,10 @@ PROC_ERR:
 		Resume Next
 		Resume
 	End Sub
-    Public Function CallFinalizeMethod() As Object
+    Public Function CallFinalizeMethod() As Object Implements _IControlType.CallFinalizeMethod
         Me.Finalize()
         System.GC.SuppressFinalize(Me)
+        Return Nothing
     End Function
     Private Sub CommControl_Receive() Handles CommControl.OnReceive
         Dim Buffer(300) As Byte

@@ -32,6 +32,10 @@ Partial Friend Class clsPanelMsg
 	Public RetryCount As Short
 	Public RetryMax As Short
 	Public TimeOut As Short
+	''' <summary>
+	''' The frame as first built, so a retry can send it again unchanged.
+	''' </summary>
+	Public OutputBuffer As Object
 
 	''' <summary>
 	''' Every new message runs Class_Initialize_Renamed right after the base constructor.
@@ -39,5 +43,14 @@ Partial Friend Class clsPanelMsg
 	Public Sub New()
 		MyBase.New()
 		Class_Initialize_Renamed()
+	End Sub
+
+	Private Sub Class_Initialize_Renamed()
+		Timestamp = Now
+		Priority = 1
+		RetryMax = 3
+		TimeOut = 10
+		MsgType = modGlobals.eMsgType.mtSDI
+		MsgParams = New Object(1) {}
 	End Sub
 End Class

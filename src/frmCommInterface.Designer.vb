@@ -1,51 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmCommInterface
 #Region "Windows Form Designer generated code "
-    <System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
-        MyBase.New()
-        If m_vb6FormDefInstance Is Nothing Then
-            If m_InitializingDefInstance Then
-                m_vb6FormDefInstance = Me
-            Else
-                Try
-                    If System.Reflection.Assembly.GetExecutingAssembly.EntryPoint.DeclaringType Is Me.GetType Then
-                        m_vb6FormDefInstance = Me
-                    End If
-                Catch
-                End Try
-            End If
-        End If
-        DefInstance.IsInitializing = True
-        'This call is required by the Windows Form Designer.
-        InitializeComponent()
-        DefInstance.IsInitializing = False
-        FormsCollection.FormsList.Add(Me)
-        Form_Initialize_Renamed()
-        AddHandler Me.Closed, AddressOf frmCommInterface_Closed
-        AddHandler UComm.OnComm, AddressOf UComm_OnComm
-        AddHandler cmdModemdial.Click, AddressOf cmdModemdial_Click
-        AddHandler cmdTestPanel.Click, AddressOf cmdTestPanel_Click
-        AddHandler cmdTestNetwork.Click, AddressOf cmdTestNetwork_Click
-        AddHandler txtRemotePort.TextChanged, AddressOf txtRemotePort_TextChanged
-        AddHandler cmbBaudRate.SelectedIndexChanged, AddressOf cmbBaudRate_SelectedIndexChanged
-        AddHandler cmbConnect.SelectedIndexChanged, AddressOf cmbConnect_SelectedIndexChanged
-        AddHandler txtRemoteHost.TextChanged, AddressOf txtRemoteHost_TextChanged
-        AddHandler cmdAnswer.Click, AddressOf cmdAnswer_Click
-        AddHandler cmdCancel.Click, AddressOf cmdCancel_Click
-        AddHandler cmdConnect.Click, AddressOf cmdConnect_Click
-        AddHandler tmrNetAnswer.Tick, AddressOf tmrNetAnswer_Tick
-    End Sub
-    'Form overrides dispose to clean up the component list.
-    <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
-        FormsCollection.FormsList.Remove(Me)
-        m_vb6FormDefInstance = Nothing
-        If Disposing Then
-            If Not components Is Nothing Then
-                components.Dispose()
-            End If
-        End If
-        MyBase.Dispose(Disposing)
-    End Sub
     'Required by the Windows Form Designer
     Friend WithEvents UComm As AxMSCommLib.AxMSComm
     'NOTE: The following procedure is required by the Windows Form Designer

@@ -365,7 +365,7 @@ ERROR_HANDLER:
                         Next
                     Case 15 'CURRENT_DATETIME
                         For i = 0 To 22
-                            If Data(i) <> 0 Then gWirelessData = CStr(True)
+                            If Data(22 + i) <> 0 Then gWirelessData = CStr(True)
                         Next
                 End Select
 
