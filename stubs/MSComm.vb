@@ -1,6 +1,7 @@
 ' Stand-in for the MSComm serial-port ActiveX control (AxMSCommLib.AxMSComm, MSCommLib enums).
 ' CommPort N is the device named by environment variable MSCOMM_COM<N> (e.g. a pty). A
-' background thread reads the device into a buffer; OnComm is raised on the UI thread.
+' background thread reads the device into a buffer; OnComm is raised on the UI thread, with
+' comEvRing when the modem's RING arrives (a pty carries no ring-indicator line).
 ' Runs on Mono on Linux (the pty fallback polls the device through libc).
 Imports System.Collections.Generic
 Imports System.ComponentModel
@@ -39,6 +40,7 @@ Namespace AxMSCommLib
         Private ReadOnly m_Lock As New Object
         Private ReadOnly m_Buffer As New List(Of Byte)
         Private m_Arrived As Boolean
+        Private m_Ring As Boolean
         Private WithEvents m_Timer As System.Windows.Forms.Timer
 
         Public Event OnComm As EventHandler
@@ -191,6 +193,8 @@ Namespace AxMSCommLib
                         m_Buffer.Add(buf(i))
                     Next
                     m_Arrived = True
+                    ' A pty has no ring-indicator line: the modem's RING result stands for it.
+                    If Latin1.GetString(buf, 0, n).Contains("RING") Then m_Ring = True
                 End SyncLock
             Loop
         End Sub
@@ -213,12 +217,17 @@ Namespace AxMSCommLib
         End Function
 
         Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
-            Dim bRaise As Boolean
+            Dim bRaise, bRing As Boolean
             SyncLock m_Lock
                 bRaise = m_Arrived AndAlso RThreshold > 0
+                bRing = m_Ring
                 m_Arrived = False
+                m_Ring = False
             End SyncLock
-            If bRaise Then
+            If bRing Then
+                CommEvent = MSCommLib.MSCommConstants.comEvRing
+                RaiseEvent OnComm(Me, EventArgs.Empty)
+            ElseIf bRaise Then
                 CommEvent = MSCommLib.MSCommConstants.comEvReceive
                 RaiseEvent OnComm(Me, EventArgs.Empty)
             End If
