@@ -1564,9 +1564,9 @@ ERR_Initilize:
 
     End Function
 
-	' The modem control's ring starts the answer.
+	' The modem control's ring starts the answer, once the port and the modem are ready.
 	Private Sub UComm_OnComm(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles UComm.OnComm
-		If UComm.CommEvent = MSCommLib.MSCommConstants.comEvRing Then ProcessTheRing()
+		If UComm.CommEvent = MSCommLib.MSCommConstants.comEvRing And gPortInitlized Then ProcessTheRing()
 	End Sub
 
 	Private Function ProcessTheRing() As Long
@@ -1585,6 +1585,24 @@ ERR_Initilize:
 
         Dim vErrorStrings(2) As Object
         Dim vSubstParams(4) As Object
+        Dim Response As Object = Nothing
+
+        ' Rings that come while a call is being answered are ignored.
+        If gbRinging Then Exit Function
+        gbRinging = True
+
+        ' Answer, ask the panel who it is, then log on; a failure raises at the end, so the
+        ' error path below drops the line and prepares the port again.
+        iReturn = CommConnection(True, False, False, True)
+        If iReturn = 0 Then
+            gCommControl.Connected = True
+            iReturn = SMNotify(Me, 10, Response)
+        End If
+        If iReturn = 0 Then
+            If gSettings.lPanelType = 59 Then GetDetailsEzy(Response) Else GetDetailsGV3(Response)
+            iReturn = ConnectToPanel(False)
+        End If
+        If iReturn Then Err.Raise(iReturn)
 
         Exit Function
 
@@ -2045,6 +2063,14 @@ bUConnectERR:
 
     Function UInitilize()
         On Error GoTo UCInitError
+        ' The modem twin of UInitilize_Network: the timer retries until the port and the modem
+        ' are ready; the first try runs now.
+        gUnattendedControl = UComm
+        gCommControl = Nothing
+        gCommControl = New clsModem()
+        Call InitilizeControls()
+        UOMCOMTimer.Enabled = True
+        Call Reinitilize()
 
         On Error Resume Next
 

@@ -14,12 +14,11 @@ Module modSDIFunctions
 	' and 19, payload from 22, CRC16 (hi, lo) last. The plain frame stays in OutputData and
 	' OutputBuffer for a retry and for the serial path; on the network the bytes 14..N-3 are
 	' XOR-ed with the passcode key before the CRC is computed.
-	Private Function QueueCommand(ByVal sName As String, ByVal eCommand As ECommands, ByVal baPayload() As Byte, ByVal frm As Object, ByVal iTimeOut As Short, Optional ByVal iParam As Short = 0, Optional ByVal iPriority As Short = 1, Optional ByVal bSendNow As Boolean = False) As Integer
+	Private Function NewCommand(ByVal sName As String, ByVal eCommand As ECommands, ByVal baPayload() As Byte, ByVal frm As Object, ByVal iTimeOut As Short, ByVal iParam As Short, ByVal iPriority As Short) As clsMessage
 		Dim pnl As New clsPanelMsg
 		Dim msg As New clsMessage
 		Dim lLength As Integer = 24 + baPayload.Length
 		Dim baFrame(lLength - 1) As Byte
-		On Error GoTo PROC_ERR
 
 		gTransactionID = (gTransactionID + 1) And &HFF
 		baFrame(0) = 68
@@ -45,6 +44,13 @@ Module modSDIFunctions
 		msg.OwnerGUID = frm.szGUID
 		msg.OwnerName = frm.Name
 		msg.Data = IIf(MsgQ.frmMsgQueue.bIsNetwork, EncodeFrame(baFrame), baFrame.Clone())
+		NewCommand = msg
+	End Function
+
+	' Queues the command, or with bSendNow sends it at once (msg then holds the reply, if any).
+	Private Function QueueCommand(ByVal sName As String, ByVal eCommand As ECommands, ByVal baPayload() As Byte, ByVal frm As Object, ByVal iTimeOut As Short, Optional ByVal iParam As Short = 0, Optional ByVal iPriority As Short = 1, Optional ByVal bSendNow As Boolean = False, Optional ByRef msg As clsMessage = Nothing) As Integer
+		On Error GoTo PROC_ERR
+		msg = NewCommand(sName, eCommand, baPayload, frm, iTimeOut, iParam, iPriority)
 		If bSendNow Then
 			QueueCommand = gCommControl.SendData(msg)
 		Else
@@ -182,9 +188,11 @@ PROC_ERR:
 		SMReqStatus = QueueCommand("Request Status", ECommands.cmdReqStatus, New Byte() {}, frm, iTimeOut)
 	End Function
 
-	' Asks a panel that called in for its account and phone.
-	Public Function SMNotify(ByVal frm As Object, ByVal iTimeOut As Short, ByVal bFlag As Boolean) As Integer
-		SMNotify = QueueCommand("Notify", ECommands.cmdNotify, New Byte() {}, frm, iTimeOut)
+	' Asks a panel that called in for its account and phone, at once; Response gets the reply.
+	Public Function SMNotify(ByVal frm As Object, ByVal iTimeOut As Short, ByRef Response As Object) As Integer
+		Dim msg As clsMessage = Nothing
+		SMNotify = QueueCommand("Notify", ECommands.cmdNotify, New Byte() {}, frm, iTimeOut, 0, 1, True, msg)
+		Response = msg.Data
 	End Function
 
 	' The goodbye goes last: with the lowest priority it waits until every other queued message

@@ -79,9 +79,9 @@ Module Program
         d(0) = 68 : d(2) = d.Length : d(15) = &H3C : d(14) = &HCC Xor &H3C
         If type = 59 Then
             Array.Copy(Details(), 0, d, 22, 20)
-            d(42) = &H2F
             XorBody(d, &H3C)
             d(14) = &HCC Xor &H3C : d(15) = &H3C
+            d(42) = &H2F ' the EZ marker is read as sent
         Else
             Dim codes = New Dictionary(Of Integer, Integer) From {{66, &H82}, {67, &H77}, {68, &HA2}, {69, &H83}, {70, &H78}, {71, &HA3},
                 {72, &H84}, {73, &H79}, {75, &HA0}, {74, &HA4}, {76, &HA8}, {77, &HA7}, {78, &HA6}, {82, &HA9}}
