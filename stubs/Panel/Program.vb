@@ -146,7 +146,11 @@ Module Program
             ElseIf c = 13 Then
                 Dim cmd = line.ToString().Trim().TrimStart("+"c).ToUpperInvariant()
                 line.Clear()
-                If NoModemOk OrElse Not cmd.StartsWith("AT") Then Continue Do
+                If Not cmd.StartsWith("AT") Then Continue Do
+                If NoModemOk Then
+                    Send("4" & vbCr) ' the numeric result code for ERROR
+                    Continue Do
+                End If
                 If cmd.StartsWith("ATA") Then
                     SyncLock Wr
                         Ringing = False
