@@ -66,6 +66,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 		On Error Resume Next
 
 	End Sub
+	Protected Overrides Sub Finalize()
+		Class_Terminate_Renamed()
+		MyBase.Finalize()
+	End Sub
 
 	' --------------------------------------------------------------------
 	' Comments : CommControl property

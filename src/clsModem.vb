@@ -879,6 +879,10 @@ SetCharacterError:
 
     End Function
 
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
     Public Function CallFinalizeMethod() As Object Implements _IControlType.CallFinalizeMethod
         Me.Finalize()
         GC.SuppressFinalize(Me)

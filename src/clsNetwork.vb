@@ -1242,6 +1242,10 @@ PROC_ERR:
 		Resume Next
 		Resume
 	End Sub
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
     Public Function CallFinalizeMethod() As Object Implements _IControlType.CallFinalizeMethod
         Me.Finalize()
         System.GC.SuppressFinalize(Me)

@@ -212,7 +212,8 @@ Module modGlobals
 	End Sub
 
 	' Ends the session once: queued work is dropped, the panel is told goodbye while the line is
-	' up, the line is closed and the host hears EventDisconnected with the reason (iOffset).
+	' up, the line is closed, the comm class ends (its sockets, ports and log close) and the host
+	' hears EventDisconnected with the reason (iOffset).
 	Public Sub Disconnect(ByVal iBase As Short, ByVal iOffset As Short, ByVal iComponent As Short)
 		On Error Resume Next
 		If gCommControl Is Nothing Or FQueue Is Nothing Then Exit Sub
@@ -224,6 +225,7 @@ Module modGlobals
 		If gCommControl.Connected Then SMEndSession(0, 0, FQueue, 0, False)
 		gCommControl.ControlDisconnect(Nothing, True)
 		gCommControl.Connected = False
+		gCommControl.CallFinalizeMethod()
 		DSCommEvent(IDSComm.eEventCodes.EventDisconnected, iOffset, CStr(iBase))
 	End Sub
 

@@ -13,6 +13,8 @@ Imports System.IO
 Public Module Harness
 
 	Public ReadOnly BinDir As String = AppDomain.CurrentDomain.BaseDirectory
+	' What the running host has printed so far.
+	Public HostOutput As StringWriter
 
 	' A new empty working folder for one test: the plug-in writes its error log there.
 	Public Function NewWorkDir() As String
@@ -28,22 +30,30 @@ Public Module Harness
 	End Function
 
 	' Runs the host with these arguments until its session is over (or its --timeout); onTick
-	' runs every 200 ms meanwhile. Returns what the host printed.
-	Public Function RunHost(ByVal sArgs As String, Optional ByVal onTick As Action = Nothing) As String
+	' runs every 200 ms meanwhile, and closes the host by returning True. Returns what the host
+	' printed.
+	Public Function RunHost(ByVal sArgs As String, Optional ByVal onTick As Func(Of Boolean) = Nothing) As String
 		Dim oOut As TextWriter = Console.Out
 		Dim sw As New StringWriter
 		Dim t As New Timer With {.Interval = 200}
+		HostOutput = sw
+		Dim host As New Example.Host(sArgs.Split(" "c))
 		Console.SetOut(sw)
 		Try
-			If Not onTick Is Nothing Then AddHandler t.Tick, Sub() onTick()
+			If Not onTick Is Nothing Then AddHandler t.Tick, Sub() If onTick() Then host.Close()
 			t.Start()
-			Application.Run(New Example.Host(sArgs.Split(" "c)))
+			Application.Run(host)
 		Finally
 			t.Dispose()
 			Console.SetOut(oOut)
 		End Try
 		Return sw.ToString()
 	End Function
+
+	' Ends a session that a test left live, as a host does.
+	Public Sub Shutdown()
+		CreateObject("clsCommunication_NET_LORRATRA.clsCommunication").CommShutdown(True)
+	End Sub
 
 	Public Sub Pump(ByVal bDone As Func(Of Boolean), ByVal iSeconds As Integer)
 		Dim dEnd As Date = Now.AddSeconds(iSeconds)
