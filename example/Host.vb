@@ -139,7 +139,7 @@ Public Class Host
 
 	Private Sub mTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mTimer.Tick
 		Print("timeout")
-		Close()
+		EndRun()
 	End Sub
 
 	' ---- The callbacks the plug-in makes ----
@@ -194,7 +194,14 @@ Public Class Host
 	Public Sub DSCommEvent(ByVal eCode As IDSComm.eEventCodes, ByVal vData As Object, ByVal sText As String)
 		Print("DSCommEvent " & eCode.ToString() & " " & CStr(vData) & " " & sText)
 		If eCode = IDSComm.eEventCodes.EventConnected And mSettings.iUnattended = 0 Then BeginInvoke(New MethodInvoker(AddressOf RunLaterCalls))
-		If eCode = IDSComm.eEventCodes.EventDisconnected Then BeginInvoke(New MethodInvoker(AddressOf Close))
+		If eCode = IDSComm.eEventCodes.EventDisconnected Then BeginInvoke(New MethodInvoker(AddressOf EndRun))
+	End Sub
+
+	' Mono leaves the other forms disabled after a dialog that ends by hiding itself, and a
+	' disabled form does not close.
+	Private Sub EndRun()
+		Enabled = True
+		Close()
 	End Sub
 
 End Class

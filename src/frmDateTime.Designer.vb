@@ -60,7 +60,7 @@ Partial Friend Class frmDateTime
 		Me.MaximizeBox = False
 		Me.MinimizeBox = False
 		Me.ShowInTaskbar = False
-		Me.AutoScaleBaseSize = New System.Drawing.Size(0, 0)
+		Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
 		Me.BackColor = System.Drawing.SystemColors.Control
 		Me.ControlBox = True
 		Me.Enabled = True

@@ -27,6 +27,7 @@
         Me.lvwStatus.Columns.Add("Name", 140)
         Me.lvwStatus.Columns.Add("Value", 110)
         Me.lvwStatus.FullRowSelect = True
+        Me.lvwStatus.Name = "lvwStatus"
         Me.lvwStatus.Location = New System.Drawing.Point(12, 12)
         Me.lvwStatus.Size = New System.Drawing.Size(360, 280)
         Me.lvwStatus.TabIndex = 0
@@ -35,6 +36,7 @@
         'cmdOK
         '
         Me.cmdOK.Location = New System.Drawing.Point(297, 302)
+        Me.cmdOK.Name = "cmdOK"
         Me.cmdOK.Size = New System.Drawing.Size(75, 25)
         Me.cmdOK.TabIndex = 1
         Me.cmdOK.Text = "Close"

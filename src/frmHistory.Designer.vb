@@ -29,6 +29,7 @@
         '
         Me.optAll.Checked = True
         Me.optAll.Enabled = False
+        Me.optAll.Name = "optAll"
         Me.optAll.Location = New System.Drawing.Point(12, 12)
         Me.optAll.Size = New System.Drawing.Size(150, 20)
         Me.optAll.TabIndex = 0
@@ -37,6 +38,7 @@
         'optCurrent
         '
         Me.optCurrent.Enabled = False
+        Me.optCurrent.Name = "optCurrent"
         Me.optCurrent.Location = New System.Drawing.Point(170, 12)
         Me.optCurrent.Size = New System.Drawing.Size(180, 20)
         Me.optCurrent.TabIndex = 1
@@ -44,12 +46,14 @@
         '
         'lstEvents
         '
+        Me.lstEvents.Name = "lstEvents"
         Me.lstEvents.Location = New System.Drawing.Point(12, 40)
         Me.lstEvents.Size = New System.Drawing.Size(360, 212)
         Me.lstEvents.TabIndex = 2
         '
         'cmdOK
         '
+        Me.cmdOK.Name = "cmdOK"
         Me.cmdOK.Location = New System.Drawing.Point(297, 262)
         Me.cmdOK.Size = New System.Drawing.Size(75, 25)
         Me.cmdOK.TabIndex = 3

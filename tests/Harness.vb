@@ -40,9 +40,30 @@ Public Module Harness
 		Dim host As New Example.Host(sArgs.Split(" "c))
 		Console.SetOut(sw)
 		Try
-			If Not onTick Is Nothing Then AddHandler t.Tick, Sub() If onTick() Then host.Close()
+			Dim dGiveUp As Date = Now.AddSeconds(90)
+			Dim bClosing As Boolean
+			Dim oError As Exception = Nothing
+			' The host closes when onTick says so, on an error (which would otherwise open a modal
+			' error box), or after 90 s: first any dialog still open, then, on a later tick, the host.
+			Dim OnError As Threading.ThreadExceptionEventHandler = Sub(sender, e)
+																	   oError = e.Exception
+																	   bClosing = True
+																   End Sub
+			AddHandler Application.ThreadException, OnError
+			AddHandler t.Tick, Sub()
+								   bClosing = bClosing OrElse (Not onTick Is Nothing AndAlso onTick()) OrElse Now > dGiveUp
+								   If Not bClosing Then Exit Sub
+								   Dim aOpen() As Form = Application.OpenForms.Cast(Of Form).Where(Function(f) Not f Is host).ToArray()
+								   If aOpen.Length = 0 Then aOpen = {host}
+								   For Each frm As Form In aOpen
+									   frm.Enabled = True
+									   frm.Close()
+								   Next
+							   End Sub
 			t.Start()
 			Application.Run(host)
+			RemoveHandler Application.ThreadException, OnError
+			If Not oError Is Nothing Then Throw oError
 		Finally
 			t.Dispose()
 			Console.SetOut(oOut)
@@ -91,7 +112,8 @@ Public Class PanelProcess
 	Private mProcess As Process
 	Private mLines As New List(Of String)
 
-	Public Sub New(ByVal sArgs As String)
+	' bWait waits until it is ready; a call-home panel is started from a running host without.
+	Public Sub New(ByVal sArgs As String, Optional ByVal bWait As Boolean = True)
 		mProcess = New Process
 		mProcess.StartInfo = New ProcessStartInfo("mono", """" & Path.Combine(BinDir, "Panel.exe") & """ " & sArgs)
 		mProcess.StartInfo.UseShellExecute = False
@@ -103,7 +125,7 @@ Public Class PanelProcess
 												End Sub
 		mProcess.Start()
 		mProcess.BeginOutputReadLine()
-		Assert.True(WaitFor("READY", 20), "the panel stand-in did not start")
+		If bWait Then Assert.True(WaitFor("READY", 20), "the panel stand-in did not start")
 	End Sub
 
 	Public ReadOnly Property Output As String

@@ -30,7 +30,7 @@ Public Class SyncTests
 		Dim bProgressShown As Boolean
 		Dim sOut As String = RunHost("--timeout 40 --mode 1 --attended --port " & iListen & " --pif " & Path.Combine(sDir, "panel.pif") & " startup sendreceive",
 				Function()
-					If panel Is Nothing Then panel = New PanelProcess("--callhome 127.0.0.1:" & iListen & " --type 59")
+					If panel Is Nothing Then panel = New PanelProcess("--callhome 127.0.0.1:" & iListen & " --type 59", False)
 					If Not Application.OpenForms("frmWorkInProgress") Is Nothing Then bProgressShown = bProgressShown Or Application.OpenForms("frmWorkInProgress").Visible
 					If ClickOn("frmPanelSyncro", "optRecvPanel") Then ClickOn("frmPanelSyncro", "cmdOK")
 					Return HostOutput.ToString().Contains("RECV_END")

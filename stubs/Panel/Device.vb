@@ -77,7 +77,9 @@ Module Device
         For Each e In Events
             sb.Append("event=" & e.Key & "," & e.Value.ToString("yyyy-MM-dd HH:mm", Inv) & vbLf)
         Next
-        File.WriteAllText(StateFile, sb.ToString())
+        ' Written aside and moved in place, so a reader never sees half a file.
+        File.WriteAllText(StateFile & ".new", sb.ToString())
+        If File.Exists(StateFile) Then File.Replace(StateFile & ".new", StateFile, Nothing) Else File.Move(StateFile & ".new", StateFile)
     End Sub
 
     Function StampBytes(d As Date) As Byte()
