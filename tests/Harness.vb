@@ -18,7 +18,7 @@ Public Module Harness
 
 	' A new empty working folder for one test: the plug-in writes its error log there.
 	Public Function NewWorkDir() As String
-		NewWorkDir = Path.Combine(Path.GetTempPath(), "rps-test-" & Guid.NewGuid().ToString("N"))
+		NewWorkDir = Path.Combine(Path.GetTempPath(), "comm-test-" & Guid.NewGuid().ToString("N"))
 		Directory.CreateDirectory(NewWorkDir)
 		Environment.CurrentDirectory = NewWorkDir
 	End Function

@@ -1,4 +1,4 @@
-' Stand-in for the BoschPanel.Network UDP socket control: a UdpClient whose waiting datagrams
+' Stand-in for the Network UDP control in the socket control namespace that clsNetwork imports: a UdpClient whose waiting datagrams
 ' are announced by OnReceive on the UI thread (polled by a WinForms timer).
 Imports System.Net
 Imports System.Net.Sockets
