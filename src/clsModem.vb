@@ -49,6 +49,7 @@ Friend Class clsModem
     ' ------------------------------------------------------------
     Private Function ControlDisconnect(Optional ByRef frm As frmCommInterface = Nothing, Optional ByRef bDisplay As Boolean = True) As Integer Implements _IControlType.ControlDisconnect
         On Error GoTo ControlError
+        ControlDisconnect = 0
         m_bConnected = False
         If CommControl.PortOpen Then
             If m_bRemote Then
@@ -70,7 +71,6 @@ Friend Class clsModem
             DebugPrint("Port is closed...")
         End If
 
-        ControlDisconnect = 0
         On Error Resume Next
         Exit Function
 ControlError:
@@ -83,7 +83,7 @@ ControlError:
             .LogError()
         End With
         ' Resume Next logs the error and continues with the next statement. The remaining steps
-        ' therefore still run, and the function returns 0.
+        ' therefore still run, and the function returns the error number.
         Resume Next
     End Function
 
@@ -461,9 +461,18 @@ ErrControl:
             End If
 
             ' The success text is checked first, so it wins when a failure text is also in the
-            ' buffer.
+            ' buffer; the failure and busy texts come before the numeric result codes.
             If InStr(sResp, szSuccessResponse) <> 0 Then
                 ModemTextCmd = 0
+                Exit Do
+            ElseIf InStr(sResp, szFailResponse & vbCrLf) Then
+                'did not like comparison string by itself because it
+                'yielded false equals when strSend_NO_CARRIER not
+                'here
+                ModemTextCmd = 1
+                Exit Do
+            ElseIf InStr(sResp, "BUSY") Then
+                ModemTextCmd = 3
                 Exit Do
             ElseIf Len(sResp) > 0 Then
                 For i = 0 To UBound(sResponses)
@@ -482,15 +491,6 @@ ErrControl:
                         End If
                     End If
                 Next i
-            ElseIf InStr(sResp, szFailResponse & vbCrLf) Then
-                'did not like comparison string by itself because it
-                'yielded false equals when strSend_NO_CARRIER not
-                'here
-                ModemTextCmd = 1
-                Exit Do
-            ElseIf InStr(sResp, "BUSY") Then
-                ModemTextCmd = 3
-                Exit Do
             End If
         Loop
 Exit_Function:
@@ -854,7 +854,7 @@ ErrorHandler:
         bSetChar = False
 
         Do
-            If CommControl.OutBufferCount > 0 Then
+            If CommControl.OutBufferCount = 0 Then
                 CommControl.Output = abNewChar
                 bSetChar = True
             End If

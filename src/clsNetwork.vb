@@ -428,7 +428,7 @@ PROC_ERR:
                         Case &H22
                             Err.Raise(vbObjectError + 25040)
                         Case &H23
-                            Err.Raise(vbObjectError + 250341)
+                            Err.Raise(vbObjectError + 25041)
                         Case &H24
                             Err.Raise(vbObjectError + 5000)
                         Case &H25
@@ -1297,7 +1297,7 @@ PROC_ERR:
         strPort1 = PI_CommControl.RemotePort
        
         If IsLocalconnRequest = True And PIComm_IP = PI_CommControl.LocalIP And PIComm_Port = PI_CommControl.RemotePort Then
-            If gSettings.lPanelType = 74 Or 75 Or 76 Or 82 Then
+            If gSettings.lPanelType = 74 Or gSettings.lPanelType = 75 Or gSettings.lPanelType = 76 Or gSettings.lPanelType = 82 Then
                 If UBound(Buffer) >= 10 Then
                     ReDim IPBuffer(2)
                     System.Buffer.BlockCopy(Buffer, 0, IPBuffer, 0, 2)
@@ -1345,7 +1345,7 @@ PROC_ERR:
                 UPanelIP = Convert.ToString(strIP)
                 UPortIP = Convert.ToString(strPort1)
 
-                If (Buffer(42) Xor a) = Convert.ToInt64(47, 16) Then 'Dispatch failed to Send
+                If (Buffer(42) Xor a) = &H2F Then 'Dispatch failed to Send
                     iTmp = 47
                 Else
                     iTmp = Buffer(42)
@@ -1461,7 +1461,7 @@ PROC_ERR:
                 End If
 
             Else
-                If lEnd Xor a = &H2F Then
+                If (lEnd Xor a) = &H2F Then
                     gSettings.lPanelType = 59
                     GetDetailsEzy(EncodedData)
                     Dim objFQueue As New frmCommInterface
@@ -1504,7 +1504,7 @@ PROC_ERR:
             gTwoFish = CBool(((UBound(baData) - 17) Mod 16 = 0) And gTwoFish)
         End If
         If gTwoFish Then
-            If (((UBound(baData) - 17) Mod 16) <> 0) Then GoTo Proc_Exit
+            If (((UBound(baData) - 17) Mod 16) <> 0) Then CheckEncryptedLength = -1 : GoTo Proc_Exit
             DebugPrint("Decrypting: " & DebugConvert(baData, -1, -1, False))
             baDecryptedData = DecryptData(baData, m_sEncryptionKey)
         Else

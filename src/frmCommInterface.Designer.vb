@@ -41,7 +41,6 @@
         Me.UComm = New AxMSCommLib.AxMSComm
         CType(Me.UComm, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
-        Me.SuspendLayout()
         '
         'txtPassCode
         '

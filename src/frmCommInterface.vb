@@ -49,11 +49,11 @@ Partial Friend Class frmCommInterface
 		End If
 	  End If
 	  'This call is required by the Windows Form Designer.
-	  DefInstance.IsInitializing = True
+	  Me.IsInitializing = True
 	  InitializeComponent()
 	  ' The flag is True only while InitializeComponent runs, so handlers raised by designer
 	  ' property assignments can be told apart from user edits.
-	  DefInstance.IsInitializing = False
+	  Me.IsInitializing = False
 	  ' Registration happens before Form_Initialize_Renamed, so that code already finds this form
 	  ' in FormsList.
 	  FormsCollection.FormsList.Add(Me)
@@ -63,8 +63,8 @@ Partial Friend Class frmCommInterface
 	'Form overrides dispose to clean up the component list.
 	Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
 	  FormsCollection.FormsList.Remove(Me)
-	  ' Disposing any instance clears the shared default, not just the instance that set it.
-	  m_vb6FormDefInstance = Nothing
+	  ' Only disposing the default instance clears the shared default.
+	  If m_vb6FormDefInstance Is Me Then m_vb6FormDefInstance = Nothing
 	  If Disposing Then
 		If components IsNot Nothing Then
 		  components.Dispose()
@@ -323,7 +323,7 @@ L1:
     End Sub
 
     Private Sub txtInitString_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtInitString.TextChanged
-        If DefInstance.IsInitializing Then Exit Sub
+        If Me.IsInitializing Then Exit Sub
         CanIConnect()
     End Sub
 
@@ -332,12 +332,12 @@ L1:
     End Sub
 
     Private Sub txtVoicePhone_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtVoicePhone.TextChanged
-        If DefInstance.IsInitializing Then Exit Sub
+        If Me.IsInitializing Then Exit Sub
         CanIConnect()
     End Sub
 
     Private Sub txtPassCode_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtPassCode.TextChanged
-        If DefInstance.IsInitializing Then Exit Sub
+        If Me.IsInitializing Then Exit Sub
 
         ' Each keystroke pushes the passcode to the global and to the message queue, so they never
         ' lag behind the box.
@@ -377,7 +377,7 @@ L1:
         Dim intPos As Short
         Dim strTemp As String
 
-        If DefInstance.IsInitializing Then Exit Sub
+        If Me.IsInitializing Then Exit Sub
 
         On Error GoTo ErrorHandler
 

@@ -74,7 +74,7 @@ Partial Friend Class frmDateTime
 		Me.Timer1.Enabled = True
 		Me.cmdCancel.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
 		Me.cmdCancel.Text = "Cancel"
-		Me.AcceptButton = Me.cmdCancel
+		Me.CancelButton = Me.cmdCancel
 		Me.cmdCancel.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cmdCancel.Size = New System.Drawing.Size(121, 25)
 		Me.cmdCancel.Location = New System.Drawing.Point(390, 267)

@@ -272,6 +272,8 @@ PROC_ERR:
             .AddlText = ""
             .LogError()
         End With
+        ' Raised on to ResponseReceived, which disconnects and hides the dialog.
+        Err.Raise(Err.Number)
         Resume PROC_EXIT
         Resume
     End Sub

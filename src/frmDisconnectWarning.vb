@@ -65,8 +65,8 @@ HandlerForDisplay:
 	
 	
 	Private Sub frmDisconnectWarning_Load(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles MyBase.Load
-		' Replaces the designer captions with localized strings. A failed lookup keeps the
-		' designer text.
+		' Replaces the designer captions, and the default title, with localized strings. A failed
+		' lookup keeps the designer text.
 		VBLM_SetProperties()
 		'Center the form
 		Me.SetBounds(VB6.TwipsToPixelsX((VB6.PixelsToTwipsX(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width) - VB6.PixelsToTwipsX(Me.Width)) / 2), VB6.TwipsToPixelsY((VB6.PixelsToTwipsY(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height) - VB6.PixelsToTwipsY(Me.Height)) / 2), 0, 0, Windows.Forms.BoundsSpecified.X Or Windows.Forms.BoundsSpecified.Y)
@@ -76,7 +76,8 @@ HandlerForDisplay:
 	Private Sub VBLM_SetProperties()
 		On Error Resume Next
 		
-		Me.Text = GetMultiString(263)
+		' Only the default title is localized; a title passed to Display stays.
+		If Me.Text = "Warning:" Then Me.Text = GetMultiString(263)
 		cmdMoreInfo.Text = GetMultiString(264)
 		cmdOK.Text = GetMultiString(124)
 		On Error GoTo 0

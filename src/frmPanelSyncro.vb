@@ -401,13 +401,13 @@ ERROR_HANDLER:
                             End If
                         Next
                         gFlowDirection = eSyncMode.smAutoSync
+                        ' Auto sync transfers data only when the CRCs differed; the dialog's OK
+                        ' does its own transfer.
+                        If bDifferent Then
+                            PerformPanelSyncronization()
+                        End If
                     Else
                         DSCommEvent(IDSComm.eEventCodes.ecHidingForm, 0, CStr(-1))
-                    End If
-                    ' This runs after the branch above, so auto sync transfers data only when the
-                    ' CRCs differed.
-                    If bDifferent And gAutoSync Then
-                        PerformPanelSyncronization()
                     End If
                     ' Heartbeat and diagnostic refresh are enabled again once the sync decision is
                     ' made.
@@ -469,13 +469,13 @@ ERROR_HANDLER:
                         Next
                         gFlowDirection = eSyncMode.smAutoSync
                         gMode = eSyncMode.smAutoSync
+                        ' Auto sync transfers data only when the CRCs differed; the dialog's OK
+                        ' does its own transfer.
+                        If bDifferent Then
+                            PerformPanelSyncronization()
+                        End If
                     Else
                         DSCommEvent(IDSComm.eEventCodes.ecHidingForm, 0, CStr(-1))
-                    End If
-                    ' This runs after the branch above, so auto sync transfers data only when the
-                    ' CRCs differed.
-                    If bDifferent And gAutoSync Then
-                        PerformPanelSyncronization()
                     End If
                     FQueue.HeartbeatEnabled(True)
                     FQueue.DiagRefreshEnabled(True)

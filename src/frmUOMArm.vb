@@ -41,7 +41,8 @@ ErrLbl:
         RemoveGUIDObject(szGUID)
     End Sub
 	Public Sub ResponseReceived(ByRef msg As clsMessage)
-		Dim cmdMaxResponses As Object
+		' Reply codes (byte 14) from cmdNAK up are refusals.
+		Const cmdMaxResponses As Short = &H100
 		Dim bCleanDisconnect As Boolean
 		On Error GoTo ResponseReceivedErr
 		' Replies owned by another window are ignored.
@@ -56,7 +57,7 @@ ErrLbl:
 		If IsNothing(ResponseData) Then
 			Err.Raise(vbObjectError + 5001)
 		End If
-		If (ResponseData(0) >= modFunctions.ECommands.cmdNAK) And (ResponseData(0) < cmdMaxResponses) Then
+		If (ResponseData(14) >= modFunctions.ECommands.cmdNAK) And (ResponseData(14) < cmdMaxResponses) Then
 			Err.Raise(vbObjectError + 5001)
 		Else
 			' bArmState picks the follow-up step, and any value other than 1, 2 or 3 starts none.

@@ -186,7 +186,7 @@ HandlerForEncryptData:
 				End If
 
 			Next j
-		Loop While DataLength > i
+		Loop While DataLength > i And pos < DataSize - 18
 		DecryptData = VB6.CopyArray(ReturnVal)
 
 ExitDecryptData:

@@ -246,7 +246,7 @@ Module modErrorList
 	Public Const ERR_READEXPANDEDPOINTSSTATUS As Integer = &H800415EF
 	Public Const ERR_READAREAOPTIONSSTATUS As Integer = &H800415F0
 	Public Const ERR_READKEYPADOPTIONSSTATUS As Integer = &H800415F1
-	Public Const ERR_READFLAGSTATUS As Integer = &H800415E0
+	Public Const ERR_READFLAGSTATUS As Integer = &H800415F2
 	'
 	'*****************************************************************************
 	'*** Send request section ***

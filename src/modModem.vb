@@ -258,7 +258,7 @@ SendError:
 						Err.Raise(-2147196464)
 						
 					Case 35
-						Err.Raise(-2146971163)
+						Err.Raise(-2147196463)
 						
 					Case 36
 						Err.Raise(-2147216504)
@@ -280,6 +280,9 @@ SendError:
 						
 					Case 42
 						Err.Raise(-2147196457)
+						
+					Case Else
+						Err.Raise(-2147216479)
 						
 				End Select
 			Else

@@ -49,4 +49,22 @@ Public Class ModemTests
 		Assert.DoesNotContain("DSValidateAccount", sOut)
 	End Sub
 
+	' The modem says ERROR in words: initialisation fails at once, not after its 100 s waits.
+	<Fact>
+	Public Sub ModemErrorInWordsFailsTheInitialisationAtOnce()
+		Dim sPanel As String = ""
+		Assert.Contains("DSWriteToActivity -2", CallIn("--no-modem-ok --error-text", "--timeout 30 startup", sPanel,
+				Function() HostOutput.ToString().Contains("DSWriteToActivity -2")))
+	End Sub
+
+	' The panel refuses the arm: once the retries are spent the session ends with an error, and no
+	' arm is reported.
+	<Fact>
+	Public Sub RefusedArmEndsTheSessionWithAnError()
+		Dim sPanel As String = ""
+		Dim sOut As String = CallIn("--refuse-arm", "--timeout 100 startup unattended:away", sPanel)
+		Assert.DoesNotContain("UNOCCUPIED_PROTECTION_ARM", sOut)
+		Assert.Contains("EventDisconnected 49", sOut)
+	End Sub
+
 End Class

@@ -42,4 +42,14 @@ Public Class SessionTests
 		Assert.Contains(CStr(ERR_INVALID_PASSCODE), File.ReadAllText(Path.Combine(sDir, "errors.log")))
 	End Sub
 
+	' Disposing a second window leaves the shared default window in place.
+	<Fact>
+	Public Sub DisposingASecondCommFormKeepsTheDefault()
+		Dim frmDefault As frmCommInterface = frmCommInterface.DefInstance
+		Dim frm As New frmCommInterface
+		frm.Dispose()
+		Assert.Same(frmDefault, frmCommInterface.DefInstance)
+		frmDefault.Dispose()
+	End Sub
+
 End Class

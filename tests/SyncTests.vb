@@ -90,6 +90,21 @@ Public Class SyncTests
 		Assert.Equal(Block(baFile, 2), Block(pif.PifContents, 2))
 	End Sub
 
+	' The disconnect warning shows the title its caller gives.
+	<Fact>
+	Public Sub DisconnectWarningShowsTheCallersTitle()
+		Dim sTitle As String = Nothing
+		Using t As New Timer With {.Interval = 200}
+			AddHandler t.Tick, Sub()
+								   Dim frm As Form = Application.OpenForms("frmDisconnectWarning")
+								   If Not frm Is Nothing AndAlso frm.Visible Then sTitle = frm.Text : ClickOn("frmDisconnectWarning", "cmdOK")
+							   End Sub
+			t.Start()
+			Call New frmDisconnectWarning().Display("Losing the connection", "", "Wireless")
+		End Using
+		Assert.Equal("Wireless", sTitle)
+	End Sub
+
 	<Fact>
 	Public Sub NothingMovesWhenPanelAndFileMatch()
 		Dim sDir As String = NewWorkDir()

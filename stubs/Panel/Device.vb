@@ -5,7 +5,7 @@ Module Device
     Public Passcode As String = "123456", Product As String = "21", Dst As Boolean
     Public Account As String = "123456", Phone As String = "5551234", StateFile As String
     Public Blocks(20)() As Byte, Stamps(20) As Date, Offset As TimeSpan
-    Public HasUtc As Boolean, Utc As Integer, Arm As Integer, Goodbyes As Integer
+    Public HasUtc As Boolean, Utc As Integer, Arm As Integer, Goodbyes As Integer, RefuseArm As Boolean
     Public Events As New List(Of KeyValuePair(Of Integer, Date))
     Private Challenge(3) As Byte, Rand As New Random()
     Private ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
@@ -172,6 +172,7 @@ Module Device
                 Save()
                 Return ack(none)
             Case &H1F
+                If RefuseArm Then Return nak(0)
                 Arm = If(f(22) = 3, 0, f(22))
                 LogEvent(f(22))
                 Say("ARM " & Arm)

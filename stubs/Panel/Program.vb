@@ -5,12 +5,12 @@ Imports System.Threading
 
 Module Program
     Private Udp As UdpClient, Home As IPEndPoint
-    Private Wr As FileStream, Ringing As Boolean, NoModemOk As Boolean
+    Private Wr As FileStream, Ringing As Boolean, NoModemOk As Boolean, ErrorText As Boolean
 
     Sub Main(args As String())
         Dim opt As New Dictionary(Of String, String)
         For i = 0 To args.Length - 1
-            If args(i) = "--dst" OrElse args(i) = "--no-modem-ok" Then
+            If {"--dst", "--no-modem-ok", "--error-text", "--refuse-arm"}.Contains(args(i)) Then
                 opt(args(i)) = ""
             ElseIf i + 1 < args.Length Then
                 opt(args(i)) = args(i + 1) : i += 1
@@ -23,13 +23,15 @@ Module Program
         If opt.ContainsKey("--state") Then StateFile = opt("--state")
         Dst = opt.ContainsKey("--dst")
         NoModemOk = opt.ContainsKey("--no-modem-ok")
+        ErrorText = opt.ContainsKey("--error-text")
+        RefuseArm = opt.ContainsKey("--refuse-arm")
         Init()
         If opt.ContainsKey("--serial") Then
             RunSerial(opt("--serial"))
         ElseIf opt.ContainsKey("--udp") OrElse opt.ContainsKey("--callhome") Then
             RunUdp(If(opt.ContainsKey("--udp"), CInt(opt("--udp")), 0), If(opt.ContainsKey("--callhome"), opt("--callhome"), Nothing), If(opt.ContainsKey("--type"), CInt(opt("--type")), 59))
         Else
-            Console.Error.WriteLine("usage: Panel.exe (--udp PORT | --callhome HOST:PORT --type T | --serial PATH) [--passcode P] [--product N] [--dst] [--account A] [--phone P] [--state FILE] [--no-modem-ok]")
+            Console.Error.WriteLine("usage: Panel.exe (--udp PORT | --callhome HOST:PORT --type T | --serial PATH) [--passcode P] [--product N] [--dst] [--account A] [--phone P] [--state FILE] [--no-modem-ok [--error-text]] [--refuse-arm]")
         End If
     End Sub
 
@@ -79,9 +81,9 @@ Module Program
         d(0) = 68 : d(2) = d.Length : d(15) = &H3C : d(14) = &HCC Xor &H3C
         If type = 59 Then
             Array.Copy(Details(), 0, d, 22, 20)
+            d(42) = &H2F ' the EZ marker, XOR-ed with the rest
             XorBody(d, &H3C)
             d(14) = &HCC Xor &H3C : d(15) = &H3C
-            d(42) = &H2F ' the EZ marker is read as sent
         Else
             Dim codes = New Dictionary(Of Integer, Integer) From {{66, &H82}, {67, &H77}, {68, &HA2}, {69, &H83}, {70, &H78}, {71, &HA3},
                 {72, &H84}, {73, &H79}, {75, &HA0}, {74, &HA4}, {76, &HA8}, {77, &HA7}, {78, &HA6}, {82, &HA9}}
@@ -148,7 +150,7 @@ Module Program
                 line.Clear()
                 If Not cmd.StartsWith("AT") Then Continue Do
                 If NoModemOk Then
-                    Send("4" & vbCr) ' the numeric result code for ERROR
+                    Send(If(ErrorText, "ERROR" & vbCrLf, "4" & vbCr)) ' in words, or the numeric result code
                     Continue Do
                 End If
                 If cmd.StartsWith("ATA") Then
