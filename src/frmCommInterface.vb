@@ -1227,7 +1227,7 @@ ChallengeTimeout:
 					For I = 22 To 25
 						' Each revision byte is padded to two digits (7 gives "07"), so param 4 is
 						' four digits, such as "0102".
-						If Len(obj(I)) < 2 Then
+						If Len(CStr(obj(I))) < 2 Then
 							sRevBuff(I - 22) = "0" & obj(I)
 						Else
 							sRevBuff(I - 22) = CStr(obj(I))
@@ -1240,7 +1240,7 @@ ChallengeTimeout:
 					For I = 26 To 38 Step 4
 						sVendorVer = ""
 						For nTmp = 0 To 3
-							If Len(obj(I + nTmp)) < 2 Then
+							If Len(CStr(obj(I + nTmp))) < 2 Then
 								sVendorVer = sVendorVer & "0" & obj(I + nTmp)
 							Else
 								sVendorVer = sVendorVer & obj(I + nTmp)

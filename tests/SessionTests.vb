@@ -27,6 +27,8 @@ Public Class SessionTests
 		pif.LoadPIF(Path.Combine(sDir, "panel.pif"))
 		pif.GetParam(0, 0, 4, vRev)
 		Assert.Equal("0102", vRev)
+		pif.GetParam(0, 0, 6, vRev)
+		Assert.Equal("10000000", vRev)
 	End Sub
 
 	<Fact>

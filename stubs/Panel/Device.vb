@@ -127,7 +127,7 @@ Module Device
                 Dim p(22) As Byte
                 p(0) = 5 : p(1) = 3 : p(2) = 1 : p(3) = 2
                 For i = 0 To 3
-                    p(4 + i * 4) = 1
+                    p(4 + i * 4) = 10
                 Next
                 p(22) = Convert.ToByte(Product, 16)
                 Return ack(p)
