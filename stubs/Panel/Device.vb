@@ -200,8 +200,8 @@ Module Device
                 Return ack(Details())
             Case &H26
                 Goodbyes += 1
-                Say("GOODBYE")
                 Save()
+                Say("GOODBYE")
                 Return Nothing
         End Select
         Return nak(&H25)
