@@ -298,7 +298,7 @@ ErrHandler:
 		' returns; the original result is not kept.
 		lReturn = CheckPanelSyncronization(Fsync)
 		If lReturn Then
-			Err.Raise(-2147216503)
+			Err.Raise(vbObjectError + 5001)
 		End If
 
 		CommSendReceive = 0

@@ -99,7 +99,7 @@ ControlError:
             sMessage = GetMultiString(157)
             sMessage = ReplaceVariable(sMessage, "APP_NAME", "RPS")
             MsgBox(GetMultiString(309) & vbNewLine & GetMultiString(310), MsgBoxStyle.OkOnly, sMessage)
-            Err.Raise(-2147216470)
+            Err.Raise(ERR_INCOMINGRINGINGNG)
         Else
             If Not frm Is Nothing Then
                 frm.AddStatus(GetMultiString(311))
@@ -217,11 +217,11 @@ ControlError:
         ' also shows a message box.
         If lRetValue Then
             If lRetValue = 2 Then ' BUSY
-                Err.Raise(-2147216493)
+                Err.Raise(ERR_MODEM_COMMUNICATE)
             ElseIf lRetValue = 1 Then ' NO CONNECT
-                Err.Raise(-2147216491)
+                Err.Raise(ERR_NOCARRIER)
             ElseIf lRetValue = 3 Then ' CONNECT BUSY
-                Err.Raise(-2147216469)
+                Err.Raise(ERR_MODEM_BUSY)
             Else
                 Err.Raise(lRetValue)
             End If
@@ -237,10 +237,10 @@ Exit_Function:
         ' An abort overrides the result, even after a successful connect.
         If m_bAbortPending Then
             m_bConnected = False
-            Connect = -2147216501
+            Connect = ABORT_CONNECTION
             Exit Function
         End If
-        If lRetValue = -2147216501 Then
+        If lRetValue = ABORT_CONNECTION Then
             Exit Function
         End If
         ' In MODEM CALLBACK mode the status line appears only while bModemdial is still set. The
@@ -287,7 +287,7 @@ ControlError:
         ' first; the check below confirms it closed.
         If CommControl.PortOpen Then CommControl.PortOpen = False
         CommControl.CommPort = CShort(gSettings.CommPort)
-        If CommControl.PortOpen Then Err.Raise(-2147216494)
+        If CommControl.PortOpen Then Err.Raise(ERR_PORTPREP)
         System.Threading.Thread.Sleep(500)
 
         ' The settings string is "baud,parity,data bits,stop bits". For example, "2400,n,8,1" is
@@ -307,7 +307,7 @@ ControlError:
         ' earlier return value with the port error.
         If Not CommControl.PortOpen Then
             If Not frm Is Nothing Then frm.AddStatus(GetMultiString(316))
-            PortPrep = -2147216494
+            PortPrep = ERR_PORTPREP
         End If
         Exit Function
 
@@ -335,7 +335,7 @@ ErrControl:
         On Error GoTo ErrControl
 
         Do
-            If m_bAbortPending Then Err.Raise(-2147216501) 'ERR_ABORTPENDING
+            If m_bAbortPending Then Err.Raise(ABORT_CONNECTION)
 
             lRetValue = ModemTextCmd(ResetCmd, "OK", "ERROR", 100)
             ' An abort during the wait leaves the loop without raising the reset error; the check
@@ -345,20 +345,20 @@ ErrControl:
             Else
                 If lRetValue And Not m_bAbortPending Then
                     If Not frm Is Nothing Then frm.AddStatus(GetMultiString(317))
-                    Err.Raise(-2147216499)
+                    Err.Raise(ERR_MODEMRESET)
                 End If
                 Exit Do
             End If
         Loop
 
-        If m_bAbortPending Then Err.Raise(-2147216501) 'ERR_ABORTPENDING
+        If m_bAbortPending Then Err.Raise(ABORT_CONNECTION)
 
         ' The init string is sent only once, with no retries.
         lRetValue = ModemTextCmd(PreDialInit, "OK", "ERROR", 100)
         If lRetValue And Not m_bAbortPending Then
             If Not frm Is Nothing Then frm.AddStatus(GetMultiString(318))
             If Not frm Is Nothing Then frm.AddStatus(GetMultiString(319))
-            Err.Raise(-2147216490)
+            Err.Raise(ERR_MODEM_INIT)
         End If
 
         ControlInitialize = 0
@@ -448,7 +448,7 @@ ErrControl:
         Do Until ((System.DateTime.Now.TimeOfDay.TotalSeconds) > lExpiration Or m_bAbortPending)
             System.Windows.Forms.Application.DoEvents()
             If Not CommControl.PortOpen Then
-                Err.Raise(-2147216501) 'ERR_ABORTPENDING
+                Err.Raise(ABORT_CONNECTION)
             End If
             sResp = sResp & CommControl.Input
             If Len(szATCmd) > 0 Then
@@ -594,9 +594,9 @@ ControlError:
             lRetValue = ModemTextCmd("ATA", "CONNECT", "NO CARRIER", 120)
             If lRetValue Then
                 If lRetValue = 2 Then ' BUSY
-                    Err.Raise(-2147216493)
+                    Err.Raise(ERR_MODEM_COMMUNICATE)
                 ElseIf lRetValue = 1 Then ' NO CONNECT
-                    Err.Raise(-2147216491)
+                    Err.Raise(ERR_NOCARRIER)
                 Else
                     Err.Raise(lRetValue)
                 End If
@@ -656,7 +656,7 @@ ErrControl:
         Else
             ' CheckPanelBaud treats this error number as a retryable timeout, but it is still
             ' logged every time.
-            Err.Raise(-2147216478)
+            Err.Raise(ERR_WAITFORCHAR)
         End If
 
         GetCharacter = 0
@@ -906,7 +906,7 @@ SetCharacterError:
         ' any other byte is skipped.
         Do While i <= 255
             '20021015
-            If gCommControl.AbortPending Then Err.Raise(-2147216501) 'ERR_ABORTPENDING
+            If gCommControl.AbortPending Then Err.Raise(ABORT_CONNECTION)
 
             lRetValue = GetCharacter(b, 5)
             If lRetValue = 0 Then
@@ -915,18 +915,18 @@ SetCharacterError:
                     bFound = True
                     Exit Do
                 End If
-            ElseIf lRetValue = -2147216478 Then ' TIMEOUT
+            ElseIf lRetValue = ERR_WAITFORCHAR Then ' TIMEOUT
                 ' Sleep here some time
                 System.Threading.Thread.Sleep(100)
             Else
                 '20021015  2.1
-                Err.Raise(-2147216467) 'unable to read from comm port
+                Err.Raise(ERR_CHAR_TIMEOUT) 'unable to read from comm port
             End If
             i = i + 1
         Loop
 
         If Not bFound Then
-            Err.Raise(-2147216482) 'PANEL NOT FOUND
+            Err.Raise(ERR_PANELNOTRESPONDING) 'PANEL NOT FOUND
         End If
 
         Dim lReadTimeOut As Long
@@ -950,7 +950,7 @@ SetCharacterError:
                 bFound = False
                 Do
                     lRetValue = GetCharacter(b, 5)
-                    If lRetValue = -2147216478 Then
+                    If lRetValue = ERR_WAITFORCHAR Then
                     ElseIf lRetValue = 0 Then
                         'if not timeout
                         If b = byReceiveBuffer(0) Then
@@ -962,7 +962,7 @@ SetCharacterError:
                     bFound
 
                 If Not bFound Then
-                    Err.Raise(-2147216467)
+                    Err.Raise(ERR_CHAR_TIMEOUT)
                 End If
             End If
             byReceiveBuffer(lLoop1) = b
@@ -974,7 +974,7 @@ SetCharacterError:
         For lLoop1 = 3 To 0 Step -1
             For i = lLoop1 To 1 Step -1
                 If byReceiveBuffer(i) <> byReceiveBuffer(i - 1) Then
-                    Err.Raise(-2147216482) 'raise error
+                    Err.Raise(ERR_PANELNOTRESPONDING) 'raise error
                 End If
             Next i
         Next lLoop1

@@ -352,17 +352,17 @@ PROC_ERR:
             newmsg1 = msg
             m_iRetryCount = m_iRetryCount + 1
 
-            If iRet = vbObjectError + 5019 Then
+            If iRet = HANGUP_CALLBACK Then
                 'case no response is detected.
                 objPanel.CallBackFlag = True
 
-            ElseIf iRet = vbObjectError + 5006 Then
+            ElseIf iRet = ERR_NAK_RESPONSE Then
                 'case a NACK is detected.
 
                 m_iNoOfNacks = m_iNoOfNacks + 1
                 ' panel has refused because add to Queue has failed
                 If (objDataTemp(16) = &H2F) Then
-                    Err.Raise(vbObjectError + 25053)
+                    Err.Raise(ERR_ACCESS_DENIED)
                 End If
 
                 ' resend if there is more retries
@@ -422,39 +422,39 @@ PROC_ERR:
 
                     Select Case objDataTemp(16)
                         Case &H20
-                            Err.Raise(vbObjectError + 25038)
+                            Err.Raise(ERR_INVALID_MSG_LEN)
                         Case &H21
-                            Err.Raise(vbObjectError + 25039)
+                            Err.Raise(ERR_INVALID_CMD)
                         Case &H22
-                            Err.Raise(vbObjectError + 25040)
+                            Err.Raise(ERR_INVALID_CMD_MOD)
                         Case &H23
                             Err.Raise(vbObjectError + 25041)
                         Case &H24
-                            Err.Raise(vbObjectError + 5000)
+                            Err.Raise(ERR_INVALID_PASSCODE)
                         Case &H25
-                            Err.Raise(vbObjectError + 25042)
+                            Err.Raise(ERR_POINT_NOT_BYPASSABLE)
                         Case &H26
-                            Err.Raise(vbObjectError + 25043)
+                            Err.Raise(ERR_INVALID_CRC16_CHK)
                         Case &H27
-                            Err.Raise(vbObjectError + 25044)
+                            Err.Raise(ERR_INVALID_MSG_HEADER)
                         Case &H28
-                            Err.Raise(vbObjectError + 25045)
+                            Err.Raise(ERR_INVALID_SESSION_ID)
                         Case &H29
-                            Err.Raise(vbObjectError + 25046)
+                            Err.Raise(ERR_INVALID_DATA)
                         Case &H2A
-                            Err.Raise(vbObjectError + 25047)
+                            Err.Raise(ERR_SETTING_CHIME)
                         Case &H2B
-                            Err.Raise(vbObjectError + 25049)
+                            Err.Raise(ERR_POINT_UNBYPASSED)
                         Case &H2C
-                            Err.Raise(vbObjectError + 25050)
+                            Err.Raise(ERR_INVALID_CHALLENGE)
                         Case &H2D
-                            Err.Raise(vbObjectError + 25051)
+                            Err.Raise(ERR_INVALID_HVKEY)
                         Case &H2E
-                            Err.Raise(vbObjectError + 25052)
+                            Err.Raise(ERR_INVALID_APPLICATION_ID)
                         Case &H2F
-                            Err.Raise(vbObjectError + 25053)
+                            Err.Raise(ERR_ACCESS_DENIED)
                         Case Else
-                            Err.Raise(vbObjectError + 5025, , , , )
+                            Err.Raise(ERR_NAKSEXCEEDED, , , , )
                     End Select
 
                 End If
@@ -546,10 +546,10 @@ PROC_ERR:
         Dim newdata As Byte
 
         Start = NetBuffer(0)
-        If Start <> 68 Then Err.Raise(vbObjectError + 5027, , , , )
+        If Start <> 68 Then Err.Raise(ERR_BAD_TRANSACTION, , , , )
         Dim lNumBytes As Short
         lNumBytes = MakeLong(NetBuffer(1), NetBuffer(2))
-        If lNumBytes > MAX_BUFFER_SIZE Then Err.Raise(vbObjectError + 5043, , , , )
+        If lNumBytes > MAX_BUFFER_SIZE Then Err.Raise(ERR_BUFFERSIZE_OVERFLOW, , , , )
 
         ReDim buffer1(lNumBytes - 1)
         ReDim buffer(lNumBytes - 3)
@@ -577,17 +577,17 @@ PROC_ERR:
         lPacketCRC = MakeLong(buffer1(lNumBytes - 2), buffer1(lNumBytes - 1))
 
         If lBufferCRC <> lPacketCRC Then
-            Err.Raise(vbObjectError + 5024, , , , )
+            Err.Raise(ERR_INVALIDCHECKSUM, , , , )
         End If
 
         If objData(14) <> ECommands.cmdAck Then
             ReceiveResponse = 1
-            Err.Raise(vbObjectError + 5006, , , , )
+            Err.Raise(ERR_NAK_RESPONSE, , , , )
         End If
 
         If msg.Name = "Get Challenge" Then
             If lNumBytes < 28 Then
-                Err.Raise(vbObjectError + 5006, , , , )
+                Err.Raise(ERR_NAK_RESPONSE, , , , )
             End If
         End If
 
@@ -596,7 +596,7 @@ PROC_ERR:
 PROC_EXIT:
         On Error Resume Next
 
-        If Not (ReceiveResponse = vbObjectError + 5003) And Not (ReceiveResponse = vbObjectError + 5031) Then
+        If Not (ReceiveResponse = ABORT_CONNECTION) And Not (ReceiveResponse = ERR_TIMEOUT) Then
             objData = CopyArray(NetBuffer)
         End If
 
@@ -1359,7 +1359,7 @@ PROC_ERR:
             
             byGuideType = Buffer(0)
             If byGuideType <> 68 Then
-                Err.Raise(vbObjectError + 5027, , , , )
+                Err.Raise(ERR_BAD_TRANSACTION, , , , )
             End If
 
             lNumBytes1 = MakeLong(Buffer(1), Buffer(2))

@@ -481,7 +481,7 @@ ErrorHandler:
     ''' <summary>
     ''' Runs up to three stages in a fixed order: port, then control init, then dial or answer. Each
     ''' optional flag skips one stage. Returns 0 on success or the raised error number. Each stage
-    ''' checks AbortPending first and raises -2147216501 if an abort was asked for. DoEvents lets a
+    ''' checks AbortPending first and raises ABORT_CONNECTION if an abort was asked for. DoEvents lets a
     ''' pending abort click be seen before the check.
     ''' </summary>
     Private Function CommConnection( _
@@ -511,10 +511,10 @@ ErrorHandler:
                     ' A port that fails to open is written to the activity log with the configured
                     ' port and clears the ringing flag before failing.
                     gbRinging = False
-                    Err.Raise(-2147216494)
+                    Err.Raise(ERR_PORTPREP)
                 End If
             Else
-                Err.Raise(-2147216501)
+                Err.Raise(ABORT_CONNECTION)
             End If
         End If
 
@@ -529,16 +529,16 @@ ErrorHandler:
 
                 rtn = gCommControl.ControlInitialize(Me, True)
 
-                ' ControlInitialize returning -2147216490 is let through as success. Any other
+                ' ControlInitialize returning ERR_MODEM_INIT is let through as success. Any other
                 ' non-zero value fails.
-                If ((rtn <> 0) And (rtn <> -2147216490)) Then
+                If ((rtn <> 0) And (rtn <> ERR_MODEM_INIT)) Then
                     If ClientCallback IsNot Nothing Then
                         ClientCallback.DSWriteToActivity(-2, GetMultiString(1955))
                     End If
-                    Err.Raise(-2147216493)
+                    Err.Raise(ERR_MODEM_COMMUNICATE)
                 End If
             Else
-                Err.Raise(-2147216501)
+                Err.Raise(ABORT_CONNECTION)
             End If
         End If
 
@@ -551,10 +551,10 @@ ErrorHandler:
                 End If
 
                 If rtn Then
-                    Err.Raise(-2147216484)
+                    Err.Raise(ERR_CONNECTION_NOT_ESTABLISHED)
                 End If
             Else
-                Err.Raise(-2147216501)
+                Err.Raise(ABORT_CONNECTION)
             End If
         End If
 
@@ -629,13 +629,13 @@ ErrorHandler:
             szMsg = "123456"
             rtn = SMPasscode(szMsg, Me, 5, False)
 
-            ' Any non-zero passcode result is reported as -2147216503, and the original code is
+            ' Any non-zero passcode result is reported as vbObjectError + 5001, and the original code is
             ' lost.
             If (rtn) Then
-                Err.Raise(-2147216503)
+                Err.Raise(vbObjectError + 5001)
             End If
         Else
-            Err.Raise(-2147216501)
+            Err.Raise(ABORT_CONNECTION)
         End If
 
         ConnectToPanel = 0
@@ -999,7 +999,7 @@ ErrHandler:
 			obj = msg.Data
 			' A reply with no payload is treated as a failure.
 			If IsNothing(obj) Then
-				Err.Raise(-2147216503)
+				Err.Raise(vbObjectError + 5001)
 			End If
 			Response = msg.Name
 			pnl = GetGUIDObject(msg.ClientGUID)
@@ -1059,7 +1059,7 @@ ErrHandler:
 							Else
 								'Try again
 								nErrNum = SMTestComm((Me), 5, False)
-								If nErrNum <> gEC_NO_ERROR Then Err.Raise(-2147216503)
+								If nErrNum <> gEC_NO_ERROR Then Err.Raise(vbObjectError + 5001)
 							End If
 
 
@@ -1118,7 +1118,7 @@ ChallengeTimeout:
 								'UPGRADE_WARNING: Couldn't resolve default property of object vbNull. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 								AddLogEntry(sMsg, Nothing)
 								AddStatus(GetMultiString(1359))
-								Err.Raise(-2147216473)
+								Err.Raise(ERR_TIMEOUT)
 							Else
 								If m_CurrControl = eControlType.ctNetwork And gSettings.EncryptionType = NET_RpsTLB.ICommSettings.eEncryptionTypes.EncryptionNone And Not g_bAckReceived Then gTwoFish = Not gTwoFish
 								DebugPrint("Retry " & CStr(m_iRetryCount))
@@ -1139,7 +1139,7 @@ ChallengeTimeout:
 						' instead of the passcode.
 						If m_bPinging = True Then
 							nErrNum = SMTestComm((Me), 5, False)
-							If nErrNum <> gEC_NO_ERROR Then Err.Raise(-2147216503)
+							If nErrNum <> gEC_NO_ERROR Then Err.Raise(vbObjectError + 5001)
 						Else
 							' The status lines show only once, but the passcode is sent on every
 							' ack.
@@ -1163,7 +1163,7 @@ ChallengeTimeout:
 							tNewPasscode = New String("0"c, 6)
 							Mid(tNewPasscode, 1, Len(txtPassCode.Text)) = VB.Mid(txtPassCode.Text, 1, 6)
 							nErrNum = SMPasscode(tNewPasscode, (Me), 5, False)
-							If nErrNum <> gEC_NO_ERROR Then Err.Raise(-2147216503)
+							If nErrNum <> gEC_NO_ERROR Then Err.Raise(vbObjectError + 5001)
 						End If
 					End If
 				Case "Passcode Verification"
@@ -1187,7 +1187,7 @@ ChallengeTimeout:
 						End If
 						'UPGRADE_WARNING: Couldn't resolve default property of object obj(15). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 						If obj(15) = 36S Then
-							Err.Raise(-2147216504)
+							Err.Raise(ERR_INVALID_PASSCODE)
 						End If
 					End If
 				Case "Get Version Information"
@@ -1211,7 +1211,7 @@ ChallengeTimeout:
 					' gives "21", which is 21. A byte whose hex form has a letter makes CDbl
 					' raise, which ends in ErrHandler.
 					If CDbl(Hex(obj(44))) <> gSettings.ProductID Then
-						Err.Raise(-2147216486)
+						Err.Raise(ERR_BADPANEL_TYPES)
 					End If
 
 					sTempRevString = GetMultiString(161)
@@ -1255,11 +1255,11 @@ ChallengeTimeout:
 					gPIF.LoadPIF(gPIF.Datfile)
 
 					nErrNum = SMAuthenticated((Me), 5, False)
-					If nErrNum <> gEC_NO_ERROR Then Err.Raise(-2147216503)
+					If nErrNum <> gEC_NO_ERROR Then Err.Raise(vbObjectError + 5001)
 
 				Case "RPS Authenticated"
 					'UPGRADE_WARNING: Couldn't resolve default property of object obj(14). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-					If obj(14) <> ECommands.cmdAck Then Err.Raise(-2147216503)
+					If obj(14) <> ECommands.cmdAck Then Err.Raise(vbObjectError + 5001)
 					nErrNum = GetDSTStatus((Me), 5, False)
 				Case "DST Status"
 					FQueue.HeartbeatEnabled(True)
@@ -1274,10 +1274,10 @@ ChallengeTimeout:
 							panel_DST = 0
 						End If
 					Else
-						Err.Raise(-2147216503)
+						Err.Raise(vbObjectError + 5001)
 					End If
 					nErrNum = SMGetPanelMinUTC((Me), 5, False)
-					If nErrNum <> gEC_NO_ERROR Then Err.Raise(-2147216503)
+					If nErrNum <> gEC_NO_ERROR Then Err.Raise(vbObjectError + 5001)
 				Case "GetPanelMinUTC"
 					'UPGRADE_WARNING: Couldn't resolve default property of object obj(14). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 					If obj(14) = ECommands.cmdAck Then
@@ -1315,7 +1315,7 @@ ChallengeTimeout:
 							End If
 						End If
 					Else
-						Err.Raise(-2147216503)
+						Err.Raise(vbObjectError + 5001)
 					End If
 					' This point is reached only after the panel's time reply is acked. The
 					' unattended mode then picks how work starts.
@@ -2600,7 +2600,7 @@ ErrorHandler:
         Else
             ' When AbortPending is already set, this error is logged and iStatus stays 0, so the
             ' teardown at ExitPoint is skipped.
-            Err.Raise(-2147216501)
+            Err.Raise(ABORT_CONNECTION)
         End If
         Dim bUseWait As Boolean
         If iStatus = 0 Then
@@ -2686,7 +2686,7 @@ ErrorHandler:
             System.Windows.Forms.Application.DoEvents()
             iStatus = CheckIP(True) 'Verbose state is true
             If iStatus <> 0 Then
-                Err.Raise(-2147216471)
+                Err.Raise(ERR_INVALIDHOST)
             End If
 
             sIp = gValidIp

@@ -301,7 +301,7 @@ UpdateForm_Error:
 
         RecvData = msg.Data
         ' Missing data goes to the error path, which disconnects.
-        If VB.IsNothing(RecvData) Then Err.Raise(-2147216503)
+        If VB.IsNothing(RecvData) Then Err.Raise(eRPSCustomErrs.eMsgRetNoData)
         ' The panel data is handled as 21 blocks, which matches the 0..20 loops.
         ItemCount = 21
         Select Case msg.Name
@@ -375,7 +375,7 @@ UpdateForm_Error:
                 ' handler then sets bError, so the exit path disconnects and switches to cancel
                 ' mode.
                 For i = 0 To 20
-                    If gChkDiff(i) Then Err.Raise(-2147216480)
+                    If gChkDiff(i) Then Err.Raise(ERR_INVALIDCHECKSUM)
                 Next i
                 'unload the form
                 CloseForm()
@@ -397,7 +397,7 @@ ResponseReceived_Exit:
         End If
         ' ErrNumber is set only in the error handler, so without an error neither branch below
         ' does anything.
-        If ErrNumber = -2147216477 Then
+        If ErrNumber = ERR_BAD_TRANSACTION Then
             Dim LostConnect_cap As String
             LostConnect_cap = GetMultiString(1001)
             Dim Lostconnect_Msg As String

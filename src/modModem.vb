@@ -83,7 +83,7 @@ Retry:
 				
 				'--- Receive Break (For EZ300, framing error for ESER Soft Reset) ---
 				If Status = 2 Then
-					Err.Raise(-2147216488)
+					Err.Raise(NO_LOCAL_CONNECTION)
 				End If
 				
 			End If
@@ -141,7 +141,7 @@ Retry:
 					AddLogEntry(GetMultiString(330), Data)
 				End If
 				
-				If Status = -2147216498 Then
+				If Status = ERR_NAK_RESPONSE Then
 					
 					BuffLen = BuffLen + 1
 					cMsg.RetryCount = cMsg.RetryCount + 1
@@ -166,7 +166,7 @@ Retry:
 						'---We sent it, but they did not receive it
 						GoTo SendError
 					End If
-				ElseIf Status = -2147216467 Then
+				ElseIf Status = ERR_CHAR_TIMEOUT Then
 					cMsg.RetryCount = cMsg.RetryCount + 1
 					If cMsg.RetryCount <= cMsg.RetryMax Then
 						
@@ -186,7 +186,7 @@ Retry:
 						
 						cMsg.RetryCount = cMsg.RetryCount + 1
 						
-						If (cMsg.RetryCount > cMsg.RetryMax) Or (Status = -2147216461) Then
+						If (cMsg.RetryCount > cMsg.RetryMax) Or (Status = ERR_BUFFERSIZE_OVERFLOW) Then
 							
 							If cMsg.RetryCount > cMsg.RetryMax Then
 								
@@ -195,7 +195,7 @@ Retry:
 								AddLogEntry(sMsg)
 								'add a new entry for when too many retries are made
 							Else
-								If Status = -2147216461 Then
+								If Status = ERR_BUFFERSIZE_OVERFLOW Then
 									'add a new entry for violating buffer limit
 									sMsg = GetMultiString(332)
 									sMsg = ReplaceVariable(sMsg, "MAX", CStr(MAX_BUFFER_SIZE))
@@ -249,45 +249,45 @@ SendError:
 			If Not IsNothing(Temp) Then
 				Select Case Temp(16)
 					Case 32
-						Err.Raise(-2147196466)
+						Err.Raise(ERR_INVALID_MSG_LEN)
 						
 					Case 33
-						Err.Raise(-2147196465)
+						Err.Raise(ERR_INVALID_CMD)
 						
 					Case 34
-						Err.Raise(-2147196464)
+						Err.Raise(ERR_INVALID_CMD_MOD)
 						
 					Case 35
-						Err.Raise(-2147196463)
+						Err.Raise(vbObjectError + 25041)
 						
 					Case 36
-						Err.Raise(-2147216504)
+						Err.Raise(ERR_INVALID_PASSCODE)
 						
 					Case 37
-						Err.Raise(-2147196462)
+						Err.Raise(ERR_POINT_NOT_BYPASSABLE)
 						
 					Case 38
-						Err.Raise(-2147196461)
+						Err.Raise(ERR_INVALID_CRC16_CHK)
 						
 					Case 39
-						Err.Raise(-2147196460)
+						Err.Raise(ERR_INVALID_MSG_HEADER)
 						
 					Case 40
-						Err.Raise(-2147196459)
+						Err.Raise(ERR_INVALID_SESSION_ID)
 						
 					Case 41
-						Err.Raise(-2147196458)
+						Err.Raise(ERR_INVALID_DATA)
 						
 					Case 42
-						Err.Raise(-2147196457)
+						Err.Raise(ERR_SETTING_CHIME)
 						
 					Case Else
-						Err.Raise(-2147216479)
+						Err.Raise(ERR_NAKSEXCEEDED)
 						
 				End Select
 			Else
 				'--- Send attempts exceeded the retry max - FLAG AN ERROR ---
-				Err.Raise(-2147216479)
+				Err.Raise(ERR_NAKSEXCEEDED)
 			End If
 		End If
 		
@@ -367,7 +367,7 @@ ErrorHandler:
 			
 			Status = cModem.GetCharacter([char], iMsgTimeOut)
 			If Status Then
-				Err.Raise(-2147216467)
+				Err.Raise(ERR_CHAR_TIMEOUT)
 			End If
 			
 			TempBuffer(Index) = [char]
@@ -377,13 +377,13 @@ ErrorHandler:
 		TempChar = TempBuffer(0) '' Start chr
 		'--- Verify Data Start ---
 		If TempChar <> 68 Then
-			Err.Raise(-2147216477)
+			Err.Raise(ERR_BAD_TRANSACTION)
 		End If
 		
 		DataLen = MakeLong(TempBuffer(1), TempBuffer(2))
 		'--- Verify Data Len does not exceed MAXIMUM ---
 		If DataLen > MAX_BUFFER_SIZE Then
-			Err.Raise(-2147216461)
+			Err.Raise(ERR_BUFFERSIZE_OVERFLOW)
 		End If
 		
 		'--- Allocate memory for the string being read
@@ -401,7 +401,7 @@ ErrorHandler:
 			
 			Status = cModem.GetCharacter([char], iMsgTimeOut)
 			If Status Then
-				Err.Raise(-2147216467)
+				Err.Raise(ERR_CHAR_TIMEOUT)
 			End If
 			
 			TempBuffer1(Index) = [char]
@@ -455,7 +455,7 @@ ErrorHandler:
 			'--- Calculate CRC16 ---
 			If (Calc_crc16(TempBuffer2) <> MakeLong(TempBuffer1(DataLen - 2), TempBuffer1(DataLen - 1))) Then
 				'--- Data was corrupted ---
-				Err.Raise(-2147216480)
+				Err.Raise(ERR_INVALIDCHECKSUM)
 			End If
 		Else
 		End If
@@ -464,7 +464,7 @@ ErrorHandler:
 		
 		If TempBuffer1(14) = 78 Then
 			'--- Received a negative acknowledgement ---
-			Err.Raise(-2147216498)
+			Err.Raise(ERR_NAK_RESPONSE)
 		End If
 		
 		ReceiveResponse = 0
@@ -570,7 +570,7 @@ ErrorHandler:
 			
 			Status = cModem.GetCharacter([char], iMsgTimeOut)
 			If Status Then
-				Err.Raise(-2147216476)
+				Err.Raise(ERR_WAITSYNC)
 			End If
 			
 			If [char] = 119 Then
@@ -617,7 +617,7 @@ ErrorHandler:
 		cModem = gCommControl
 		Status = cModem.SetCharacter(iMsgTimeOut)
 		If Status Then
-			Err.Raise(-2147216476)
+			Err.Raise(ERR_WAITSYNC)
 		End If
 		
 		Sendsync = 0 'No error - everything is ok
