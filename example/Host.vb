@@ -4,7 +4,7 @@ Option Explicit On
 Imports NET_RpsTLB
 
 ''' <summary>
-''' The start: a host program that does the host's part and no more. It builds the settings and
+''' A host program that does the host's part and no more. It builds the settings and
 ''' the parameter file from its command line, creates the plug-in by its ProgId, hands it this
 ''' form as the callback object (a form, so it can own the plug-in's dialogs), makes the first call
 ''' its arguments name and keeps a message loop. The further calls run once a session is live.

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.IO
 
 ''' <summary>
-''' Jobs 5 and 6: the panel's date and time (read and set in the date/time dialog), and arming.
+''' The panel's date and time (read and set in the date/time dialog), and arming.
 ''' </summary>
 Public Class DateArmTests
 

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.IO
 
 ''' <summary>
-''' Jobs 7 and 8: the event history (shown, or logged unattended) and the diagnostics screen.
+''' The event history (shown, or logged unattended) and the diagnostics screen.
 ''' </summary>
 Public Class HistoryDiagTests
 

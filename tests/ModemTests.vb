@@ -5,7 +5,7 @@ Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>
-''' Job 11: waiting on the modem for a panel that calls in, over a pty pair made by socat.
+''' Waiting on the modem for a panel that calls in, over a pty pair made by socat.
 ''' </summary>
 Public Class ModemTests
 

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.IO
 
 ''' <summary>
-''' Job 1: a network session with no actions, and a passcode the panel refuses.
+''' A network session with no actions, and a passcode the panel refuses.
 ''' </summary>
 Public Class SessionTests
 

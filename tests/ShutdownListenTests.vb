@@ -6,7 +6,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Jobs 9 and 10: shutting a live session down, and listening for panels that call home.
+''' Shutting a live session down, and listening for panels that call home.
 ''' </summary>
 Public Class ShutdownListenTests
 

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.IO
 
 ''' <summary>
-''' Jobs 2, 3 and 4: receive the panel's blocks, send the file's, auto-sync by time stamps; the
+''' Receive the panel's blocks, send the file's, auto-sync by time stamps; the
 ''' no-update case, the sync dialogs, and the rules that pick the blocks and their direction.
 ''' </summary>
 Public Class SyncTests

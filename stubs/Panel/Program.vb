@@ -75,7 +75,7 @@ Module Program
         Loop
     End Sub
 
-    ' SPEC.md "Call-home datagram"; the panel's own address is 127.0.0.1:port.
+    ' The call-home datagram; the panel's own address is 127.0.0.1:port.
     Function CallHomeDatagram(type As Integer, port As Integer) As Byte()
         Dim d(If(type = 59, 59, 54)) As Byte
         d(0) = 68 : d(2) = d.Length : d(15) = &H3C : d(14) = &HCC Xor &H3C

@@ -1,4 +1,4 @@
-' Stand-in for the alarm panel device: frame functions (CRC, hash bytes, XOR layer) per SPEC.md.
+' Stand-in for the alarm panel device: frame functions (CRC, hash bytes, XOR layer).
 Module Proto
     Function Calc_crc16(data As Byte(), start As Integer, count As Integer) As Integer
         Dim crc As Integer = &HFFFF
