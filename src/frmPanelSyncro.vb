@@ -96,7 +96,7 @@ display_error:
 
         Dim i As Short
         ' Blocks 0 to 20 are cleared so no block is transferred.
-        For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+        For i = 0 To NUMBER_OF_CBLOCKS - 1
 
             gDataFlowDirection(i) = 0
 
@@ -137,7 +137,7 @@ cmdCancel_Click_error:
             cmdCancel_Click(cmdCancel, New System.EventArgs())
         ElseIf optRecvPanel.Checked Then
             gMode = eSyncMode.smRecv
-            For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+            For i = 0 To NUMBER_OF_CBLOCKS - 1
                 ' Only blocks marked different get a direction, and the rest are set to 0.
                 If gChkDiff(i) Then
                     gDataFlowDirection(i) = CDFD.FLOW_RECV
@@ -153,7 +153,7 @@ cmdCancel_Click_error:
             m_iStatus = 1
         ElseIf optSendPanel.Checked Then 'set so panel data is updated with datafile data
             gMode = eSyncMode.smSend
-            For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+            For i = 0 To NUMBER_OF_CBLOCKS - 1
                 If gChkDiff(i) Then
                     gDataFlowDirection(i) = CDFD.FLOW_SEND
                 Else
@@ -222,7 +222,7 @@ cmdOK_Click_error:
         ' Only the cancel path clears the directions. After OK they are left in place for the
         ' transfer.
         If (m_iStatus = 2) Then
-            For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+            For i = 0 To NUMBER_OF_CBLOCKS - 1
                 gDataFlowDirection(i) = 0
             Next
             gFlowDirection = eSyncMode.smCancel
@@ -391,7 +391,7 @@ ERROR_HANDLER:
                         bFirstSession = False
                     ElseIf gAutoSync Then
                         gMode = eSyncMode.smAutoSync
-                        For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+                        For i = 0 To NUMBER_OF_CBLOCKS - 1
                             If gChkDiff(i) Then
                                 ' With auto sync, each differing block gets its direction from the
                                 ' timestamp comparison. Equal blocks get 0.
@@ -418,7 +418,7 @@ ERROR_HANDLER:
 
             Case "GetChecksumsTimeStamps"
                 'READ CHECKSUMS
-                For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+                For i = 0 To NUMBER_OF_CBLOCKS - 1
                     ' Each block checksum takes two bytes from offset 22, with the higher-offset
                     ' byte passed first. Block 0 reads bytes 23 and 22, and block 20 reads bytes
                     ' 63 and 62.
@@ -460,7 +460,7 @@ ERROR_HANDLER:
                         Display(iSyncStatus)
                         bFirstSession = False
                     ElseIf gAutoSync Then
-                        For i = 0 To 20 ' NUMBER_OF_CBLOCKS - 1
+                        For i = 0 To NUMBER_OF_CBLOCKS - 1
                             If gChkDiff(i) Then
                                 gDataFlowDirection(i) = CompareTimestamps(i)
                             Else

@@ -303,7 +303,7 @@ UpdateForm_Error:
         ' Missing data goes to the error path, which disconnects.
         If VB.IsNothing(RecvData) Then Err.Raise(eRPSCustomErrs.eMsgRetNoData)
         ' The panel data is handled as 21 blocks, which matches the 0..20 loops.
-        ItemCount = 21
+        ItemCount = NUMBER_OF_CBLOCKS
         Select Case msg.Name
             Case "Request cBlock", "Write cBlock"
                 Cblock = GetGUIDObject(msg.ClientGUID)

@@ -10,7 +10,7 @@ Option Explicit On
 Module modExecFunctions
 
 	Private Const mcMODULE_NAME As String = "modExecFunctions"
-	Public Const CBLOCK_COUNT As Short = 21
+	Public Const NUMBER_OF_CBLOCKS As Short = 21
 	Public Const CBLOCK_SIZE As Short = 64
 
 	Public Enum eSyncMode
@@ -42,7 +42,7 @@ Module modExecFunctions
 		eMsgRetNoData = vbObjectError + 5001
 	End Enum
 
-	Private mFileChecksums(CBLOCK_COUNT - 1) As Integer
+	Private mFileChecksums(NUMBER_OF_CBLOCKS - 1) As Integer
 	Private mClockWrittenFor As Object
 
 	' First call for a sync form: writes the panel's UTC offset, whose reply writes the clock and
@@ -64,7 +64,7 @@ Module modExecFunctions
 	Public Sub CalCBlockChecksums()
 		Dim i As Short
 		gDatabyte = gPIF.PifContents
-		For i = 0 To CBLOCK_COUNT - 1
+		For i = 0 To NUMBER_OF_CBLOCKS - 1
 			mFileChecksums(i) = Calc_crc16(GetCBlockArray(i, 0))
 		Next i
 	End Sub
@@ -73,7 +73,7 @@ Module modExecFunctions
 	Public Function CompareCBlockChksums(ByVal frm As Object, ByVal bReserved As Boolean) As Integer
 		Dim i As Short
 		CalCBlockChecksums()
-		For i = 0 To CBLOCK_COUNT - 1
+		For i = 0 To NUMBER_OF_CBLOCKS - 1
 			gChkDiff(i) = (mFileChecksums(i) <> gCBlockChk_Panel(i))
 		Next i
 		CompareCBlockChksums = 0
@@ -108,11 +108,11 @@ Module modExecFunctions
 	' The block numbers, with their count as the last element.
 	Public Sub ItemPrep(ByRef Items As Object, ByVal v1 As Object, ByVal v2 As Object, ByVal v3 As Object)
 		Dim i As Short
-		Dim aItems(CBLOCK_COUNT) As Object
-		For i = 0 To CBLOCK_COUNT - 1
+		Dim aItems(NUMBER_OF_CBLOCKS) As Object
+		For i = 0 To NUMBER_OF_CBLOCKS - 1
 			aItems(i) = i
 		Next i
-		aItems(CBLOCK_COUNT) = CBLOCK_COUNT
+		aItems(NUMBER_OF_CBLOCKS) = NUMBER_OF_CBLOCKS
 		Items = aItems
 	End Sub
 
@@ -137,7 +137,7 @@ Module modExecFunctions
 		gUpdateMode = gFlowDirection
 		frm = New frmWorkInProgress
 		frm.Display(gUpdateMode)
-		For i = 0 To CBLOCK_COUNT - 1
+		For i = 0 To NUMBER_OF_CBLOCKS - 1
 			If gDataFlowDirection(i) = CDFD.FLOW_RECV Then
 				If SMReqCBlock(i, frm, 10, False) <> 0 Then Err.Raise(eMsgErr.eInvalidMsgReply)
 			ElseIf gDataFlowDirection(i) = CDFD.FLOW_SEND Then
