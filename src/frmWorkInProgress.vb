@@ -4,7 +4,7 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Imports RPSFont.clsFont
-Imports ErrorObject.clsErrorObject
+Imports NET_ErrorObject.clsErrorObject
 Imports NET_RpsTLB
 Imports NET_UCommEz200_LORRATRA.modGlobals
 Imports NET_UCommEz200_LORRATRA.modExecFunctions
@@ -124,7 +124,7 @@ cmdAbort_Click_Error:
                 ' the listener.
                 gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
 
-                DSCommEvent(IDSComm.eEventCodes.ecCommError, CObj(gRPSInstalledPath & "\" & "tempdat" & ".000"), "-1")
+                DSCommEvent(IDSComm.eEventCodes.ecCommError, gRPSInstalledPath & "\" & "tempdat" & ".000", "-1")
             End If
         Else
             If mMode = eSyncMode.smSend Then
@@ -187,7 +187,6 @@ Complete_Error:
             ' above other windows.
             Me.Show(ClientCallback)
 
-        Else
         End If
 
 Display_Exit:
@@ -254,7 +253,7 @@ UpdateForm_Error:
         On Error GoTo ResponseReceived_Error
 
         Dim RecvData As Object
-        Dim Cblock As clsPanelMsg
+        Dim PanelMsg As clsPanelMsg
         Dim Element As Object
         Dim cblockno As Short
         Dim i As Short
@@ -306,8 +305,8 @@ UpdateForm_Error:
         ItemCount = NUMBER_OF_CBLOCKS
         Select Case msg.Name
             Case "Request cBlock", "Write cBlock"
-                Cblock = GetGUIDObject(msg.ClientGUID)
-                cblockno = Cblock.MsgParams(1)
+                PanelMsg = GetGUIDObject(msg.ClientGUID)
+                cblockno = PanelMsg.MsgParams(1)
                 ' The reply is merged into the data file when receiving or when answering a
                 ' request. gDatabyte is then refreshed so it holds the merged contents.
                 If mMode = eSyncMode.smRecv Or msg.Name = "Request cBlock" Then
@@ -347,7 +346,6 @@ UpdateForm_Error:
                         'figure out the CRC of all the chk
                         Call CalCBlockChecksums()
                         Call SMGetChksmsTmp(Me, 5, False)
-                    Else
                     End If
 
                 End If
@@ -385,7 +383,7 @@ UpdateForm_Error:
 ResponseReceived_Exit:
         On Error Resume Next
         'allow next one to go
-        Cblock = Nothing
+        PanelMsg = Nothing
         If mMode = eSyncMode.smCancel And cblockno = x Then
             'send a message back to the pc to clean up the com port
 
@@ -463,7 +461,7 @@ ResponseReceived_Error:
                     ' The file is saved before the event that names it, so the receiver reads
                     ' complete data.
                     If Not gPIF Is Nothing Then gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
-                    DSCommEvent(IDSComm.eEventCodes.ecCommError, CObj(gRPSInstalledPath & "\" & "tempdat" & ".000"), "-1")
+                    DSCommEvent(IDSComm.eEventCodes.ecCommError, gRPSInstalledPath & "\" & "tempdat" & ".000", "-1")
                     MakeCallback("RECV_END", Nothing, Nothing)
 
                 ElseIf gFlowDirection = eSyncMode.smSend And Not gCommControl.AbortPending Then
@@ -475,7 +473,7 @@ ResponseReceived_Error:
                 ElseIf gFlowDirection = eSyncMode.smAutoSync And Not gCommControl.AbortPending Then
 
                     If Not gPIF Is Nothing Then
-                        If Not gPIF Is Nothing Then gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
+                        gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
                         MakeCallback("AUTOUPDATE_END", mLastSent, mLastReceived)
                     End If
 
@@ -547,7 +545,7 @@ Form_Unload_Error:
                             gPIF.SetParam(55, 0, 6, 0)
                     End Select
                     If Not gPIF Is Nothing Then gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
-                    DSCommEvent(IDSComm.eEventCodes.ecCommError, CObj(gRPSInstalledPath & "\" & "tempdat" & ".000"), "-1")
+                    DSCommEvent(IDSComm.eEventCodes.ecCommError, gRPSInstalledPath & "\" & "tempdat" & ".000", "-1")
                     MakeCallback("RECV_END", Nothing, Nothing)
 
                 ElseIf gFlowDirection = eSyncMode.smSend And Not gCommControl.AbortPending Then
@@ -559,7 +557,7 @@ Form_Unload_Error:
                 ElseIf gFlowDirection = eSyncMode.smAutoSync And Not gCommControl.AbortPending Then
 
                     If Not gPIF Is Nothing Then
-                        If Not gPIF Is Nothing Then gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
+                        gPIF.SavePIF(gRPSInstalledPath & "\" & "tempdat" & ".000")
                         MakeCallback("AUTOUPDATE_END", mLastSent, mLastReceived)
                     End If
 
