@@ -329,9 +329,9 @@ ErrControl:
         Dim iCount As Short
         Dim lRetValue As Integer
 
-        ' PAUSE is used as a retry count. The reset command is tried at most four times, each
-        ' waiting up to 100 s plus the fixed 2.1 s, so about 408 s in the worst case.
-        Const PAUSE As Short = 3 'seconds
+        ' The reset command is tried at most four times, each waiting up to 100 s plus the
+        ' fixed 2.1 s, so about 408 s in the worst case.
+        Const MAX_RESET_RETRIES As Short = 3
         On Error GoTo ErrControl
 
         Do
@@ -340,7 +340,7 @@ ErrControl:
             lRetValue = ModemTextCmd(ResetCmd, "OK", "ERROR", 100)
             ' An abort during the wait leaves the loop without raising the reset error; the check
             ' after the loop raises the abort instead.
-            If (lRetValue And Not m_bAbortPending) And (iCount < PAUSE) Then
+            If (lRetValue And Not m_bAbortPending) And (iCount < MAX_RESET_RETRIES) Then
                 iCount = iCount + 1
             Else
                 If lRetValue And Not m_bAbortPending Then
@@ -770,11 +770,8 @@ GetCharacterError:
         gTransactionID = 0
         'Set up default values
         If Not gUnattendedMode Then
-            ' Outside unattended mode the form's MSComm1 control is used. RThreshold and RTSEnable
-            ' are set again below for both cases.
+            ' Outside unattended mode the form's MSComm1 control is used.
             CommControl = FQueue.MSComm1
-            CommControl.RThreshold = 1
-            CommControl.RTSEnable = True
         Else
             CommControl = gUnattendedControl
         End If

@@ -262,7 +262,7 @@ ERROR_HANDLER:
         Dim i As Short
         Dim lRet As Integer
         Dim tmp As Integer
-        Dim SendName As Short
+        Dim iCBlock As Short
         Dim wire As String
         Dim frmDCW As frmDisconnectWarning
         Dim iSyncStatus As Short
@@ -339,8 +339,8 @@ ERROR_HANDLER:
                 End If
                 PanelMsg = GetGUIDObject(msg.ClientGUID)
                 'UPGRADE_WARNING: Couldn't resolve default property of object PanelMsg.MsgParams(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                SendName = PanelMsg.MsgParams(1)
-                Select Case SendName
+                iCBlock = PanelMsg.MsgParams(1)
+                Select Case iCBlock
                     Case 0 'DEVICE_CONFIG
                         For i = 64 To 69
                             ' Any nonzero byte in the range sets the flag, which is held as the
@@ -372,7 +372,7 @@ ERROR_HANDLER:
                 ' gWirelessCBlock is a string and is compared to a Short here, which relies on
                 ' Option Strict Off. Replies for other blocks only accumulate gWirelessData, and
                 ' only the reply for this block triggers the sync decision.
-                If SendName = gWirelessCBlock Then
+                If iCBlock = gWirelessCBlock Then
                     If CBool(gWirelessData) Then
                         'Alert the user that the RPS is losing its connection
                         wire = GetMultiString(566)
