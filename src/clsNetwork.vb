@@ -107,12 +107,10 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         Dim iRet As Integer
-        Dim iCount As Short
         Dim sStatus As String
         sStatus = GetMultiString(1457)
         sStatus = ReplaceVariable(sStatus, "DATA", CStr(PingStr))
         frm.AddStatus(sStatus)
-        iCount = iCount + 1
 
         iRet = SMGetChallenge(frm, 10, False)
         If iRet Then
@@ -343,9 +341,9 @@ PROC_ERR:
 
             Dim length1 As Byte
 
-            Dim bytedatawithoutsessid() As Byte
+            Dim bytedatawithoutcrc() As Byte
             Dim panelpasscode As Short
-            Dim datacrc As Byte
+            Dim xorkey As Byte
             Dim crclolead As Byte
             Dim crchilead As Byte
 
@@ -387,22 +385,22 @@ PROC_ERR:
                     newbytedata(19) = HashAlgo(objPanel.OutputData(2), gTransactionID, 2)
 
                     panelpasscode = Val("&H" & Right(gPassCode, 2))
-                    datacrc = (gTransactionID + panelpasscode) And &HFF
+                    xorkey = (gTransactionID + panelpasscode) And &HFF
 
                     length1 = UBound(newmsg1.Data) + 1
 
-                    ReDim bytedatawithoutsessid(length1 - 3)
-                    For ctr = 14 To UBound(bytedatawithoutsessid)
-                        newbytedata(ctr) = newbytedata(ctr) Xor datacrc
+                    ReDim bytedatawithoutcrc(length1 - 3)
+                    For ctr = 14 To UBound(bytedatawithoutcrc)
+                        newbytedata(ctr) = newbytedata(ctr) Xor xorkey
                     Next
                     newmsg1.Data = newbytedata
 
-                    For ctr = 0 To UBound(bytedatawithoutsessid)
-                        bytedatawithoutsessid(ctr) = newmsg1.Data(ctr)
+                    For ctr = 0 To UBound(bytedatawithoutcrc)
+                        bytedatawithoutcrc(ctr) = newmsg1.Data(ctr)
                     Next
 
                     'calculate the CRC
-                    crc = Calc_crc16(bytedatawithoutsessid)
+                    crc = Calc_crc16(bytedatawithoutcrc)
 
                     'put the CRC in the message
                     crchilead = HiByte(crc)
@@ -478,23 +476,23 @@ PROC_ERR:
                 newbytedata(19) = HashAlgo(objPanel.OutputData(2), gTransactionID, 2)
 
                 panelpasscode = Val("&H" & Right(gPassCode, 2))
-                datacrc = (gTransactionID + panelpasscode) And &HFF
+                xorkey = (gTransactionID + panelpasscode) And &HFF
 
                 length1 = UBound(newmsg1.Data) + 1
-                ReDim bytedatawithoutsessid(length1 - 3)
+                ReDim bytedatawithoutcrc(length1 - 3)
 
-                For ctr = 14 To UBound(bytedatawithoutsessid)
-                    newbytedata(ctr) = newbytedata(ctr) Xor datacrc
+                For ctr = 14 To UBound(bytedatawithoutcrc)
+                    newbytedata(ctr) = newbytedata(ctr) Xor xorkey
                 Next
                 newmsg1.Data = newbytedata
 
 
-                For ctr = 0 To UBound(bytedatawithoutsessid)
-                    bytedatawithoutsessid(ctr) = newmsg1.Data(ctr)
+                For ctr = 0 To UBound(bytedatawithoutcrc)
+                    bytedatawithoutcrc(ctr) = newmsg1.Data(ctr)
                 Next
 
                 'calculate the CRC
-                crc = Calc_crc16(bytedatawithoutsessid)
+                crc = Calc_crc16(bytedatawithoutcrc)
 
                 'put the CRC in the message
                 crchilead = HiByte(crc)
@@ -866,7 +864,7 @@ PROC_ERR:
 	Private Sub GetDetailsEzy(ByVal Data As Object)
 		On Error GoTo PROC_ERR
 		
-		Dim HiByte As Byte
+		Dim byXorKey As Byte
 		Dim baNumberPart(2) As Object
 		Dim baTempPart As String
 		Dim i As Integer
@@ -876,9 +874,9 @@ PROC_ERR:
 		Dim baNumber(4) As Object
 		
 		
-		HiByte = Data(15)
+		byXorKey = Data(15)
 		For k = 14 To UBound(Data) - 2
-			Data(k) = Data(k) Xor HiByte
+			Data(k) = Data(k) Xor byXorKey
 		Next 
 		
 		For k = 23 To 25
@@ -1254,14 +1252,11 @@ PROC_ERR:
     Private Sub CommControl_Receive() Handles CommControl.OnReceive
         Dim Buffer(300) As Byte
         Dim strIp As New Object
-        Dim strPort As New Object
         On Error GoTo PROC_ERR
 
         strIp = ""
-        strPort = ""
 
         CommControl.Receive(Buffer, strIp)
-        strPort = CommControl.LocalPort
 
         If RemoteHost = CStr(strIp) Then FQueue.DataArrival(Buffer)
 
@@ -1275,7 +1270,7 @@ PROC_ERR:
         Resume
     End Sub
     Private Sub PI_CommControl_ReceiveEvent() Handles PI_CommControl.OnReceive
-        Dim HiByte As Byte
+        Dim byCommand As Byte
         Dim Buffer(300) As Byte
         Dim IPBuffer() As Byte
         Dim strIP As New Object
@@ -1286,7 +1281,6 @@ PROC_ERR:
         Dim iRet As Integer
         Dim X As Integer
         Dim sTmp As String
-        Dim sTmp1 As String
         Dim baTempData() As Byte
         Dim lNumBytes1 As Short
         Dim EncodedData As Object
@@ -1301,7 +1295,6 @@ PROC_ERR:
                 If UBound(Buffer) >= 10 Then
                     ReDim IPBuffer(2)
                     System.Buffer.BlockCopy(Buffer, 0, IPBuffer, 0, 2)
-                    sTmp1 = System.Text.Encoding.Default.GetString(IPBuffer).ToString
                     If Buffer(0) = &H4F And Buffer(1) = &H4B Then
                         If Buffer(7) >= 5 Then
 
@@ -1317,8 +1310,8 @@ PROC_ERR:
                                     Exit Select
                             End Select
                         End If
-                        Dim objFQueue As New frmCommInterface
-                        iRet = objFQueue.ForACK()
+                        Dim objFComm As New frmCommInterface
+                        iRet = objFComm.ForACK()
 
                         If iRet = 0 Then
                             ClientCallback.StartPIUONGV3(PI_CommControl, CStr(strIP), CStr(strPort1))
@@ -1333,11 +1326,11 @@ PROC_ERR:
         End If
 
         If UBound(Buffer) > 15 Then
-            HiByte = Buffer(14) Xor Buffer(15)
+            byCommand = Buffer(14) Xor Buffer(15)
         End If
         Dim iTmp As Integer
         iTmp = 0
-        If HiByte = &HCC Then
+        If byCommand = &HCC Then
             If UBound(Buffer) > 42 Then
 
                 a = Buffer(15)
@@ -1352,13 +1345,13 @@ PROC_ERR:
                 End If
             End If
         End If
-        If (HiByte = &HCC And Transfercontrol = 0 And iTmp = 47) Or (HiByte = &HCC And UBound(Buffer) = 54 And (iTmp = &HA2 Or iTmp = &H77 Or iTmp = &H82 Or iTmp = &HA3 Or iTmp = &H78 Or iTmp = &H83 Or iTmp = &H84 Or iTmp = &H79 Or iTmp = &HA0 Or iTmp = &HA4 Or iTmp = &HA8 Or iTmp = &HA7 Or iTmp = &HA6 Or iTmp = &HA9)) Then
+        If (byCommand = &HCC And Transfercontrol = 0 And iTmp = 47) Or (byCommand = &HCC And UBound(Buffer) = 54 And (iTmp = &HA2 Or iTmp = &H77 Or iTmp = &H82 Or iTmp = &HA3 Or iTmp = &H78 Or iTmp = &H83 Or iTmp = &H84 Or iTmp = &H79 Or iTmp = &HA0 Or iTmp = &HA4 Or iTmp = &HA8 Or iTmp = &HA7 Or iTmp = &HA6 Or iTmp = &HA9)) Then
             Transfercontrol = Transfercontrol + 1
-            Dim byGuideType As Byte
+            Dim byStart As Byte
             Dim lEnd As Integer
             
-            byGuideType = Buffer(0)
-            If byGuideType <> 68 Then
+            byStart = Buffer(0)
+            If byStart <> 68 Then
                 Err.Raise(ERR_BAD_TRANSACTION, , , , )
             End If
 
@@ -1441,9 +1434,9 @@ PROC_ERR:
 
                 If gSettings.lPanelType = 74 Or gSettings.lPanelType = 75 Or gSettings.lPanelType = 76 Then
                     Dim str As String = "LOCAL_CONN"
-                    Dim InitStr1 As Byte() = System.Text.Encoding.Default.GetBytes(str)
+                    Dim baLocalConn As Byte() = System.Text.Encoding.Default.GetBytes(str)
                     Dim data As Object
-                    data = CopyArray(InitStr1)
+                    data = CopyArray(baLocalConn)
 
                     IsLocalconnRequest = True
                     PIComm_IP = PI_CommControl.LocalIP
@@ -1451,8 +1444,8 @@ PROC_ERR:
                     PI_CommControl.Send(data, PI_CommControl.LocalIP, CStr(PI_CommControl.RemotePort), 0, True)
                     Exit Sub
                 Else
-                    Dim objFQueue As New frmCommInterface
-                    iRet = objFQueue.ForACK()
+                    Dim objFComm As New frmCommInterface
+                    iRet = objFComm.ForACK()
                     If iRet = 0 Then
                         ClientCallback.StartPIUONGV3(PI_CommControl, CStr(strIP), CStr(strPort1))
                     Else
@@ -1464,13 +1457,13 @@ PROC_ERR:
                 If (lEnd Xor a) = &H2F Then
                     gSettings.lPanelType = 59
                     GetDetailsEzy(EncodedData)
-                    Dim objFQueue As New frmCommInterface
-                    iRet = objFQueue.ForACK()
+                    Dim objFComm As New frmCommInterface
+                    iRet = objFComm.ForACK()
                     If iRet <> 0 Then Transfercontrol = 0
                 End If
             End If
 
-        ElseIf HiByte = &HCC Then
+        ElseIf byCommand = &HCC Then
 
         ElseIf gSettings.lPanelType <> 59 Then
             ClientCallback.ReceiveData(Buffer)
