@@ -175,12 +175,14 @@ ERROR_HANDLER:
     '   DESCRIPTION:        Dialer
     '************************************************************************************
 
-    Private d As String
+    Private m_sLastHost As String
 
     Private Sub frmCommInterface_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
-        Dim Resize As New RPSFont.clsFont
-        Call Resize.SetFont(Me.Controls)
+        ' Initialize a font class.
+        Dim FontHolder As New RPSFont.clsFont
+        ' Set the font for all controls.
+        Call FontHolder.SetFont(Me.Controls)
         Call VBLM_SetProperties()
 
         ' Centre the form on the primary screen. Only X and Y are applied, so the zero width and
@@ -404,14 +406,14 @@ L1:
             End If
 BadAddress:
             Beep()
-            txtRemoteHost.Text = d
+            txtRemoteHost.Text = m_sLastHost
             txtRemoteHost.SelectionStart = 0
             txtRemoteHost.SelectionLength = Len(txtRemoteHost.Text)
             Exit For
 GoodAddress:
         Next bytTemp
 
-        d = txtRemoteHost.Text
+        m_sLastHost = txtRemoteHost.Text
         If (txtRemoteHost.Text = "") Or (txtRemoteHost.Text = "0.0.0.0") Then
             cmdConnect.Enabled = False
             cmdTestNetwork.Enabled = False
@@ -1751,8 +1753,8 @@ ErrHandler:
         Dim iCntr3 As Integer
         Dim iCntr4 As Integer
         Dim vArcData(4) As Object
-        Dim aPanel(11) As Object
-        Dim aPhone(1) As Object
+        Dim aPhone(11) As Object
+        Dim aPort(1) As Object
         Dim aIP(3) As Object
 
 		
@@ -1791,19 +1793,19 @@ ErrHandler:
                 ' empty.
                 If sTemp.IndexOf("F") > 0 Then
                     sTemp = Hex(ShiftIR((Data(i) And &HF0), 4))
-                    aPanel(iCntr2) = Hex(sTemp)
+                    aPhone(iCntr2) = Hex(sTemp)
                 Else
                     If sTemp <> "FF" Then
-                        aPanel(iCntr2) = "0"
+                        aPhone(iCntr2) = "0"
                     End If
                 End If
             ElseIf Data(i) < 16 Then
-                aPanel(iCntr2) = "0" & Hex(Data(i))
+                aPhone(iCntr2) = "0" & Hex(Data(i))
             Else
-                aPanel(iCntr2) = Hex(Data(i))
+                aPhone(iCntr2) = Hex(Data(i))
             End If
 
-            UPhone &= aPanel(iCntr2)
+            UPhone &= aPhone(iCntr2)
             iCntr2 = iCntr2 + 1
         Next
         ' Hex digits A and B stand for the keypad keys, so "12A" becomes "12#".
@@ -1823,11 +1825,11 @@ ErrHandler:
         UPort = ""
         For i = 47 To 48
             If Data(i) < 16 Then
-                aPhone(iCntr4) = "0" & Hex(Data(i))
+                aPort(iCntr4) = "0" & Hex(Data(i))
             Else
-                aPhone(iCntr4) = Hex(Data(i))
+                aPort(iCntr4) = Hex(Data(i))
             End If
-            UPort &= aPhone(iCntr4)
+            UPort &= aPort(iCntr4)
             iCntr4 = iCntr4 + 1
         Next
 
@@ -2168,7 +2170,6 @@ ErrorHandler:
             txtDataPhone.Visible = Value
             cmdModemdial.Visible = False
             If Value = True Then
-                cmdAnswer.Enabled = cmdAnswer.Enabled
                 ' The stored value is used as an index into cmbBaudRate, which holds only two
                 ' items. An index out of range raises and ends in the handler.
                 cmbBaudRate.SelectedIndex = m_iModemBaud
@@ -2204,7 +2205,6 @@ ErrorHandler:
             cmdModemdial.Visible = False
 
             If Value = True Then
-                cmdAnswer.Enabled = cmdAnswer.Enabled
                 cmbBaudRate.SelectedIndex = m_iModemBaud
             Else
                 cmdAnswer.Enabled = False
