@@ -216,7 +216,7 @@ ControlError:
         ' already an error number and is raised as it is. Raising jumps to ControlError, which
         ' also shows a message box.
         If lRetValue Then
-            If lRetValue = 2 Then ' BUSY
+            If lRetValue = 2 Then ' NO REPLY
                 Err.Raise(ERR_MODEM_COMMUNICATE)
             ElseIf lRetValue = 1 Then ' NO CONNECT
                 Err.Raise(ERR_NOCARRIER)
@@ -593,7 +593,7 @@ ControlError:
             System.Threading.Thread.Sleep(1200)
             lRetValue = ModemTextCmd("ATA", "CONNECT", "NO CARRIER", 120)
             If lRetValue Then
-                If lRetValue = 2 Then ' BUSY
+                If lRetValue = 2 Then ' NO REPLY
                     Err.Raise(ERR_MODEM_COMMUNICATE)
                 ElseIf lRetValue = 1 Then ' NO CONNECT
                     Err.Raise(ERR_NOCARRIER)

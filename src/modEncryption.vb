@@ -65,7 +65,7 @@ Module modEncryption
 		' once they cover DataSize. Empty input yields only the 18-byte header.
 		Do
 
-			If DataSize - pos < 1024 Then
+			If DataSize - pos < MAX_DATA_SIZE Then
 				BytesToEncrypt = DataSize - pos
 			Else
 				BytesToEncrypt = MAX_DATA_SIZE
@@ -163,7 +163,7 @@ HandlerForEncryptData:
 		Do
 			' Full segments of 1024 match the ones EncryptData wrote, since 1024 is already a
 			' whole number of blocks.
-			If DataSize - 18 - pos < 1024 Then
+			If DataSize - 18 - pos < MAX_DATA_SIZE Then
 				BytesToDecrypt = DataSize - 18 - pos
 			Else
 				BytesToDecrypt = MAX_DATA_SIZE

@@ -128,8 +128,8 @@ Module modErrorList
 	Public Const ERR_SENDREQWSNHUBSTATUS As Integer = &H800461CA
 	''' <summary>
 	''' This run ends at &amp;H800461CB, and ERR_PUT_PANEL_PMFU above holds &amp;H800461CC.
-	''' &amp;H800461B8 through &amp;H800461DD are one unbroken range split across two places, with
-	''' no free value between them.
+	''' &amp;H800461B8 through &amp;H800461DD are one range split across two places; only
+	''' &amp;H800461D1 and &amp;H800461D8 in it are unassigned.
 	''' </summary>
 	Public Const ERR_SENDREQCONSTATUS As Integer = &H800461CB
 	'

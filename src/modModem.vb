@@ -60,7 +60,6 @@ Module modModem
 		
 		iMsgTimeOut = 15 ' gGlobalTimeOutSeconds ' EventLogTimeOut
 		
-		cModem = gCommControl
 		TempBuffer = cMsg.OutputData
 		'---- Send the command
 		BufferSize = UBound(TempBuffer)
@@ -462,7 +461,7 @@ ErrorHandler:
 		
 		Response = VB6.CopyArray(TempBuffer1)
 		
-		If TempBuffer1(14) = 78 Then
+		If TempBuffer1(14) = ECommands.cmdNAK Then
 			'--- Received a negative acknowledgement ---
 			Err.Raise(ERR_NAK_RESPONSE)
 		End If
