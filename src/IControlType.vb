@@ -6,6 +6,9 @@ Imports NET_UCommEz200_LORRATRA.clsCommunication
 ''' </summary>
 Friend Class IControlType
     Implements _IControlType
+    '
+    ' Interface from FC_COMM module
+    '
 
 #Region "UDPControl"
 

@@ -20,6 +20,9 @@ Partial Friend Class clsNetwork
     Public RemoteHost As String
 	Public RemotePort As String
 	
+	'-----------------------------------------------------------------------------------
+	' Variables used for Tx->Rx protocol encapsulation
+	'-----------------------------------------------------------------------------------
 	Public SeqNum As Short
 	Public SeqNumIn As Short
 	Public SeqNumOut As Short
@@ -163,6 +166,7 @@ PROC_ERR:
         Resume PROC_EXIT
     End Function
 	
+	'Port Initialization --------------------------------------------------------------
 	Private Function _IControlType_PortPrep(Optional ByRef frm As frmCommInterface = Nothing, Optional ByRef bDisplay As Boolean = True) As Integer Implements _IControlType.PortPrep
 		Return 0
 	End Function

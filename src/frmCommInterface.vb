@@ -82,6 +82,7 @@ Partial Friend Class frmCommInterface
 	Public WithEvents lblStatus As System.Windows.Forms.Label
 	'--- Form level (Private) variable declarations --------------------
 
+	'Status to close form on
 	Private m_iStatus As Short
 
 	'------- End form level (Private) variable declarations ------------
@@ -349,12 +350,14 @@ L1:
         CanIConnect()
     End Sub
 
+    'Maps pass code box
     Private Sub txtPassCode_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtPassCode.Enter
         ' Select all on entry so typing replaces the old passcode.
         txtPassCode.SelectionStart = 0
         txtPassCode.SelectionLength = Len(txtPassCode.Text)
     End Sub
 
+    'Maps pass code box
     Private Sub txtPassCode_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtPassCode.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         txtPassCode.PasswordChar = "*"
@@ -1897,6 +1900,9 @@ ErrHandler:
 	End Function
 
 
+    ''' <summary>
+    ''' ctCallerID = 6 is declared out of numeric order, so do not rely on declaration order.
+    ''' </summary>
     Private Enum eControlType
         ctAutomatic = 0
         ctCallerID = 6
@@ -1917,6 +1923,9 @@ ErrHandler:
         btModemDialConnect = 6 'modem dial button
     End Enum
 
+    ''' <summary>
+    ''' The values are not in rate order, so never compare or sort them as speeds.
+    ''' </summary>
     Private Enum eBaudRate
         br1200 = 0
         br2400 = 1
@@ -2130,7 +2139,10 @@ UCInitError:
     ''' </summary>
     Private m_bPinging As Boolean
     Private m_iRetryCount As Short
+    'The current display/variable configuration
     Private m_CurrControl As eControlType
+    ' flag used when opening the frmCommInterface to not
+    ' prompt for resetting communication parameters
     Private m_bIsCancel As Boolean
 
 

@@ -74,6 +74,7 @@ Friend Class frmDateTime
     End Sub
 
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
+        'Hide current dialog from view
         ' Hiding a modal dialog ends ShowDialog, and Display then closes the form.
         Me.Hide()
     End Sub

@@ -5,6 +5,11 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports NET_RpsTLB
 Friend Class frmPanelSyncro
 	Inherits System.Windows.Forms.Form
+	
+	'===============================================================================
+	' frmPanelSyncro.frm - compares PIU file and RPS info
+	'===============================================================================
+	
 	Private Shared m_vb6FormDefInstance As frmPanelSyncro
 	Private Shared m_InitializingDefInstance As Boolean
 	Private Const mcMODULE_NAME As String = "frmPanelSyncro"
