@@ -32,7 +32,7 @@ Public Class HistoryDiagTests
 		Assert.Equal({"2026-01-02 10:00  Disarmed", "2026-01-03 11:00  Armed away", "2026-01-03 12:30  Clock set"}, aShown)
 
 		Dim sLog As String = Path.Combine(BinDir, "panel.log")
-		Dim lLogStart As Long = IIf(File.Exists(sLog), New FileInfo(sLog).Length, 0)
+		Dim lLogStart As Long = If(File.Exists(sLog), New FileInfo(sLog).Length, 0L)
 		Using panel2 As New PanelProcess("--udp " & iPort & " --state " & Path.Combine(sDir, "panel.state"))
 			Assert.Contains("EventDisconnected", RunHost("--timeout 30 --port " & iPort & " unattended:histarm"))
 		End Using
