@@ -690,6 +690,8 @@ PROC_ERR:
 
     Public ReadOnly Property InitStr() As Object
         Get
+            ' Fixed value on every call; boxed as Object to match callers that take late-bound
+            ' values.
             InitStr = "LANRAM"
         End Get
     End Property
@@ -798,6 +800,9 @@ PROC_ERR:
 		End Set
 	End Property
 	
+	''' <summary>
+	''' Only stores the flag; setting it opens or closes nothing on CommControl.
+	''' </summary>
 	Private Property _IControlType_Connected() As Boolean Implements _IControlType.Connected
 		Get
 			_IControlType_Connected = m_bConnected
@@ -816,6 +821,9 @@ PROC_ERR:
 		End Set
 	End Property
 	
+	''' <summary>
+	''' Plain flag with no checks; callers set and clear it themselves to request an abort.
+	''' </summary>
 	Private Property _IControlType_AbortPending() As Boolean Implements _IControlType.AbortPending
 		Get
 			_IControlType_AbortPending = m_bAbortPending
@@ -836,6 +844,8 @@ PROC_ERR:
 	
 	Private Property _IControlType_Name() As String Implements _IControlType.Name
 		Get
+			' An empty stored name is never returned; string 1356 from GetMultiString is shown
+			' instead.
 			If m_sName = "" Then _IControlType_Name = GetMultiString(1356) Else _IControlType_Name = m_sName
 		End Get
 		Set(ByVal Value As String)
@@ -1216,6 +1226,8 @@ PROC_ERR:
 	End Sub
 	
 	Public Sub New()
+		' All field setup happens in Class_Initialize_Renamed, so every instance is initialized
+		' before any interface member is used.
 		Call Class_Initialize_Renamed()
 	End Sub
 	
@@ -1249,6 +1261,8 @@ PROC_ERR:
         MyBase.Finalize()
     End Sub
     Public Function CallFinalizeMethod() As Object Implements _IControlType.CallFinalizeMethod
+        ' Finalize runs cleanup now, so the finalizer is suppressed afterward to keep the GC from
+        ' running it a second time.
         Me.Finalize()
         System.GC.SuppressFinalize(Me)
         Return Nothing

@@ -21,6 +21,8 @@ Friend Class frmDateTime
 			If m_InitializingDefInstance Then
 				m_vb6FormDefInstance = Me
 			Else
+				' EntryPoint is Nothing in a library; the empty Catch leaves no default instance
+				' then.
 				Try 
 					'For the start-up form, the first instance created is the default instance.
 					If System.Reflection.Assembly.GetExecutingAssembly.EntryPoint.DeclaringType Is Me.GetType Then

@@ -29,6 +29,7 @@ Friend Class frmPanelSyncro
             If m_InitializingDefInstance Then
                 m_vb6FormDefInstance = Me
             Else
+                ' EntryPoint is Nothing for an assembly without one; the empty Catch absorbs that.
                 Try
                     'For the start-up form, the first instance created is the default instance.
                     If System.Reflection.Assembly.GetExecutingAssembly.EntryPoint.DeclaringType Is Me.GetType Then
