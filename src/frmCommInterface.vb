@@ -1976,7 +1976,7 @@ ErrHandler:
             cmbConnect.SelectedIndex = 0
         End If
 
-        cmbBaudRate.SelectedIndex = 1
+        cmbBaudRate.SelectedIndex = eBaudRate.br2400
         ' Runs after the selection so the setting receives the chosen text, "2400".
         gSettings.BaudRate = cmbBaudRate.Text
 
@@ -2381,8 +2381,7 @@ ErrorHandler:
         With gSettings
             ' The array has four elements, 0 to 3, and replaces gSavedCRCs so earlier values are
             ' not carried into this session.
-            Dim saRetries(3) As Integer
-            modToolbox.gSavedCRCs = saRetries
+            modToolbox.gSavedCRCs = New Integer(3) {}
             sPrompt = GetMultiString(150)
             sPrompt = ReplaceVariable(sPrompt, "PANEL", .sPanelName)
             Me.Text = sPrompt
@@ -2418,7 +2417,7 @@ ErrorHandler:
         ' CShort on sOneTimeCode raises for non-numeric text, and an index outside 0 to 5 raises
         ' too; either way the handler logs it and the dialog still shows.
         cmbConnect.SelectedIndex = CShort(gSettings.sOneTimeCode)
-        cmbBaudRate.SelectedIndex = 1
+        cmbBaudRate.SelectedIndex = eBaudRate.br2400
 
         Dim bUseWait, bButton As Boolean
         bUseWait = True

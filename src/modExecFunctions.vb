@@ -119,7 +119,7 @@ Module modExecFunctions
 	' Asks the panel for the blocks that hold wireless devices; the sync decision waits for the
 	' reply of the last one.
 	Public Function ValidateWirelessInformation(ByVal frm As frmPanelSyncro) As Integer
-		Dim iCBlock As Object
+		Dim iCBlock As Short
 		For Each iCBlock In New Short() {0, 8, 9, 14, 15}
 			ValidateWirelessInformation = SMGetWirelessData(iCBlock, frm, 10, False)
 			If ValidateWirelessInformation <> 0 Then Exit Function
